@@ -225,9 +225,9 @@ Partial Module CommandLineSMTP
                                                                                                                             ' username and the password on the next line.
                                                                                                                             MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
                                                                                                                             MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
-                                                                                                                            ' The value "1" tells CDO to use an SSL connection
+                                                                                                                            ' The value "true" tells CDO to use an SSL connection
                                                                                                                             ' to the server for this message.
-                                                                                                                            MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                                                                                                            MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
 
                                                                                                                             ' A second pass over the attachments adds each file
                                                                                                                             ' to the message. The outcome of this pass decides

@@ -169,10 +169,10 @@ Partial Module CommandLineSMTP
                                                                                                                             SendSMTPMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpauthenticate", "1")
                                                                                                                             SendSMTPMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
                                                                                                                             SendSMTPMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
-                                                                                                                            ' The value "1" turns on SSL for the connection. It
+                                                                                                                            ' The value "true" turns on SSL for the connection. It
                                                                                                                             ' must be present before Send, because the fields
                                                                                                                             ' are read when the message is sent.
-                                                                                                                            SendSMTPMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                                                                                                            SendSMTPMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
                                                                                                                             Dim AttachFilesOK As Boolean = False
                                                                                                                             ' The same Nothing / empty / non-empty rules as the
                                                                                                                             ' first pass apply here, so this pass only ever runs

@@ -238,7 +238,7 @@ Partial Module CommandLineSMTP
                                                                                                                 ' The servers login password
                                                                                                                 NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
                                                                                                                 ' Send using ssl
-                                                                                                                NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                                                                                                NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
 
                                                                                                                 ' Attach the attachments if there are any to be attached
                                                                                                                 Dim AttachmentsAddedSuccessfully As Boolean

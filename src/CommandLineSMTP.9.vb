@@ -204,11 +204,11 @@ Partial Module CommandLineSMTP
                                                                                                                             ' added here are the credentials sent with it.
                                                                                                                             MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
                                                                                                                             MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
-                                                                                                                            ' A value of 1 makes the connection use SSL. If the
+                                                                                                                            ' A value of true makes the connection use SSL. If the
                                                                                                                             ' server does not accept SSL on the chosen port, the
                                                                                                                             ' failure surfaces as an exception from Send, and
                                                                                                                             ' its text is kept in GlobalServerResponseString.
-                                                                                                                            MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                                                                                                            MailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
 
                                                                                                                             'Initialise variables
                                                                                                                             Dim AttachmentsAddedBoolean As Boolean = False

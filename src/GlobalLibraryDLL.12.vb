@@ -610,10 +610,10 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                             CurrentMail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpauthenticate", "1")
                                                                                                                             CurrentMail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
                                                                                                                             CurrentMail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
-                                                                                                                            ' A value of 1 makes the connection to the SMTP
+                                                                                                                            ' A value of true makes the connection to the SMTP
                                                                                                                             ' server use SSL. It works together with the port
                                                                                                                             ' set below.
-                                                                                                                            CurrentMail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                                                                                                            CurrentMail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
                                                                                                                             ' The port is fixed at 443 for every message, so the
                                                                                                                             ' SMTP server must accept SSL connections on 443. To
                                                                                                                             ' use another port, change only this value.

@@ -193,7 +193,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                             MyNewHTMLMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
 
                                                                                                                             ' : SEND OVER SSL ON PORT 443
-                                                                                                                            MyNewHTMLMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                                                                                                            MyNewHTMLMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
                                                                                                                             ' THE PORT IS FIXED HERE. ONLY THE SERVER ADDRESS
                                                                                                                             ' COMES FROM THE CALLER.
                                                                                                                             MyNewHTMLMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpserverport", "443")

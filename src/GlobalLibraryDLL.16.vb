@@ -252,7 +252,7 @@ Partial Public Class GlobalLibraryDLL
             NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
 
             'Set the SSL port
-            NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+            NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
             ' The port is fixed at 443 together with SSL, so the chosen server must accept SSL
             ' SMTP on that port. ReceivedSMTPServerAddress supplies only the host.
             NewMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpserverport", "443")

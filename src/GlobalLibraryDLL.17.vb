@@ -201,11 +201,11 @@ Partial Public Class GlobalLibraryDLL
                                 '*****AUTHENTICATION AND "SSL CRYPTO TRANSMISSION" VARIABLES
                                 MessageEmail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpauthenticate", "2")
                                 ' These CDO configuration fields carry the credentials. An
-                                ' smtpauthenticate value of 2 selects NTLM, smtpusessl 1 turns SSL
+                                ' smtpauthenticate value of 2 selects NTLM, smtpusessl true turns SSL
                                 ' on, and the port is always 443 whatever server is given.
                                 MessageEmail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
                                 MessageEmail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
-                                MessageEmail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "1")
+                                MessageEmail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpusessl", "true")
                                 MessageEmail.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpserverport", "443")
 
                                 ' The attachment checks run a second time because this pass also
