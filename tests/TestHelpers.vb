@@ -14,12 +14,27 @@ Public Module TestHelpers
         End Get
     End Property
 
+    ''' <summary>The checkout's stubs folder.</summary>
+    Public ReadOnly Property StubsFolder As String
+        Get
+            Return Path.GetFullPath(Path.Combine(OutputFolder, "..", "..", "..", "..", "stubs"))
+        End Get
+    End Property
+
     ''' <summary>The certificate that stubs/make-certificate.sh made and Mono trusts.</summary>
     Public ReadOnly Property CertificatePath As String
         Get
-            Return Path.GetFullPath(Path.Combine(OutputFolder, "..", "..", "..", "..", "stubs", "certificate", "localhost.pfx"))
+            Return Path.Combine(StubsFolder, "certificate", "localhost.pfx")
         End Get
     End Property
+
+    ''' <summary>Runs a command, waits for it and fails the test when it fails.</summary>
+    Public Sub RunCommand(ByVal FileName As String, ByVal Arguments As String)
+        Using Command As Process = Process.Start(New ProcessStartInfo(FileName, Arguments) With {.UseShellExecute = False})
+            Command.WaitForExit()
+            If Command.ExitCode <> 0 Then Throw New InvalidOperationException(FileName & " " & Arguments & " exited with " & Command.ExitCode)
+        End Using
+    End Sub
 
     ''' <summary>A new empty folder under the system's temporary folder.</summary>
     Public Function NewWorkingFolder() As String
