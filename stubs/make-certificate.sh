@@ -7,7 +7,9 @@ set -euo pipefail
 folder="$(cd "$(dirname "$0")" && pwd)/certificate"
 mkdir -p "$folder"
 if [ ! -f "$folder/localhost.pfx" ]; then
-  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost" \
+  # A subject of its own for each certificate: cert-sync files trusted certificates by a hash of
+  # the subject, and drops a new one that shares the hash of one it already trusts.
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/O=CommandLineSMTP stand-in $(date +%s%N)/CN=localhost" \
     -addext "subjectAltName=DNS:localhost" \
     -keyout "$folder/localhost.key" -out "$folder/localhost.pem"
   openssl pkcs12 -export -inkey "$folder/localhost.key" -in "$folder/localhost.pem" \
