@@ -7,8 +7,7 @@ Public Class ProgramTests
     Private Function Send(ByVal Options As String, Optional ByVal Port As Integer = 2525, Optional ByVal Arguments As String = Mandatory, Optional ByVal WorkingFolder As String = Nothing) As String()
         Using Server As New SmtpStandIn(Port)
             Dim Output As String = ""
-            Dim PortOption As String = If(Port = 25, "", " /port:" & Port)
-            Assert.Equal(0, RunProgram(Arguments & PortOption & " " & Options, Output, WorkingFolder))
+            Assert.Equal(0, RunProgram(Arguments & " /port:" & Port & " " & Options, Output, WorkingFolder))
             Assert.Equal("Email sent successfully." & vbCrLf, Output)
             Dim Lines As List(Of String) = Server.Received()
             Assert.Single(Lines)
