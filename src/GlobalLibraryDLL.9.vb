@@ -194,11 +194,7 @@ Partial Public Class GlobalLibraryDLL
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & "<lom xmlns=""http://ltsc.ieee.org/xsd/LOM"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://ltsc.ieee.org/xsd/LOM lomStrict.xsd"">"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & "<general>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<title>"
-                                                            ' The title goes in as given, so any XML markup
-                                                            ' characters in it must already be escaped by the
-                                                            ' caller. The same applies to the two later title
-                                                            ' elements.
-                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & ReceivedSCOTitle & "</string>"
+                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & CompleteHTMLEncode(ReceivedSCOTitle) & "</string>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "</title>"
                                                             ' An empty description only drops this element.
                                                             ' Nothing was already turned away at the start.
@@ -219,7 +215,7 @@ Partial Public Class GlobalLibraryDLL
                                                             ManifestFileString &= vbCrLf & vbTab & "<organizations default=""org-" & ReceivedCustomSCOIDString & """>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & "<organization identifier=""org-" & ReceivedCustomSCOIDString & """ adlseq:objectivesGlobalToSystem=""false"">"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & "<title>"
-                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & ReceivedSCOTitle & "</string>"
+                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & CompleteHTMLEncode(ReceivedSCOTitle) & "</string>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & "</title>"
                                                             ' The identifierref must equal the resource
                                                             ' identifier written below ("res-" plus the same
@@ -227,7 +223,7 @@ Partial Public Class GlobalLibraryDLL
                                                             ' longer points at its resource.
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & "<item identifier=""item-" & ReceivedCustomSCOIDString & """ identifierref=""res-" & ReceivedCustomSCOIDString & """ isvisible=""true"">"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<title>"
-                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & ReceivedSCOTitle & "</string>"
+                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & CompleteHTMLEncode(ReceivedSCOTitle) & "</string>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "</title>"
                                                             ' Only scores 0 to 100 add a sequencing objective. A
                                                             ' score of -1, or any score above 100 that got past
@@ -410,10 +406,9 @@ Partial Public Class GlobalLibraryDLL
                         If ReceivedCSVFileString <> "" Then
                             Dim CSVFileStringArray() As String
                             Dim CSVFileStringArrayWithDoubleQuotesProcessed As New ArrayList
-                            ' Records are split on CR only. With CRLF text every record after the
-                            ' first keeps a leading LF, and text using only LF comes back as a
-                            ' single record.
-                            CSVFileStringArray = CStr(ReceivedCSVFileString).Split(vbCr)
+                            ' CRLF is first made one CR, then records are split on CR. Text using
+                            ' only LF comes back as a single record.
+                            CSVFileStringArray = Replace(CStr(ReceivedCSVFileString), vbCrLf, vbCr).Split(vbCr)
                             Dim CSVFileArrayCounter As Integer
                             Dim QuotesArrayCounter As Integer
                             If CSVFileStringArray.Length > 0 Then
@@ -427,10 +422,8 @@ Partial Public Class GlobalLibraryDLL
                                     If ReadyToCheckDoubleQuotesIfNumberIsEven = True Then
                                         CSVFileStringArrayWithDoubleQuotesProcessed.Add(CSVFileStringArray(CSVFileArrayCounter))
                                     Else
-                                        ' Pieces are rejoined with CRLF. A CR-only break inside
-                                        ' quotes therefore comes back as CRLF. With CRLF input,
-                                        ' "x" CR LF "y" splits into "x" and LF "y" and rejoins as
-                                        ' "x" CR LF LF "y".
+                                        ' Pieces are rejoined with CRLF, so a CR or CRLF break
+                                        ' inside quotes comes back as CRLF.
                                         CSVFileStringArrayWithDoubleQuotesProcessed(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1) &= vbCrLf & CSVFileStringArray(CSVFileArrayCounter)
                                     End If
                                     ' The double-quote count of the record built so far goes to
@@ -449,7 +442,7 @@ Partial Public Class GlobalLibraryDLL
                                 ' Blank lines between records stay in and take up positions.
                                 For QuotesArrayCounter = 0 To CSVFileStringArrayWithDoubleQuotesProcessed.Count
                                     If CSVFileStringArrayWithDoubleQuotesProcessed.Count > 0 Then
-                                        ' With CRLF input the last piece is often a lone LF, which
+                                        ' A trailing line break leaves an empty last piece, which
                                         ' this test removes.
                                         If CSVFileStringArrayWithDoubleQuotesProcessed(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1) = Nothing Or CSVFileStringArrayWithDoubleQuotesProcessed(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1) = "" Or CSVFileStringArrayWithDoubleQuotesProcessed(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1) = vbCrLf Or CSVFileStringArrayWithDoubleQuotesProcessed(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1) = vbCr Or CSVFileStringArrayWithDoubleQuotesProcessed(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1) = vbLf Then
                                             CSVFileStringArrayWithDoubleQuotesProcessed.RemoveAt(CSVFileStringArrayWithDoubleQuotesProcessed.Count - 1)
@@ -494,7 +487,7 @@ Partial Public Class GlobalLibraryDLL
             If ReceivedCSVFileString <> "" Then
                 Dim CSVFileStringArray() As String
                 Dim CSVFileStringArrayWithDoubleQuotesProcessed As New ArrayList
-                CSVFileStringArray = CStr(ReceivedCSVFileString).Split(vbCr)
+                CSVFileStringArray = Replace(CStr(ReceivedCSVFileString), vbCrLf, vbCr).Split(vbCr)
                 Dim CSVFileArrayCounter As Integer
                 Dim QuotesArrayCounter As Integer
                 Dim ReadyToCheckDoubleQuotesIfNumberIsEven As Boolean = True

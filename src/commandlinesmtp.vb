@@ -172,7 +172,7 @@ Partial Module CommandLineSMTP
 
         ReturnValue = ReturnValue & vbCrLf & vbCrLf & vbCrLf & "Full Example Including Optional Parameters With Multiple Attachments..." & vbCrLf
 
-        ReturnValue = ReturnValue & vbCrLf & "CommandLineSMTP.exe /smtpserver:mail.mydomain.com /to:me@mydomain.com /from:me-again@mydomain.com /subject:""Testing."" /messagefile:""C:\EmailBody.html"" /username:user53@MyISP.com /password:mysecurepassword /fromdisplayname:""John Doe"" /format:html /attachment:""C:\Report.xls"" /:attachment:""C:\Report.pdf"" /port:25 /usessl:no /usentlm:no" & vbCrLf
+        ReturnValue = ReturnValue & vbCrLf & "CommandLineSMTP.exe /smtpserver:mail.mydomain.com /to:me@mydomain.com /from:me-again@mydomain.com /subject:""Testing."" /messagefile:""C:\EmailBody.html"" /username:user53@MyISP.com /password:mysecurepassword /fromdisplayname:""John Doe"" /format:html /attachment:""C:\Report.xls"" /attachment:""C:\Report.pdf"" /port:25 /usessl:no /usentlm:no" & vbCrLf
 
         ' These rules are only printed for the user. This function builds text and enforces none
         ' of them.

@@ -15,12 +15,13 @@ Public Class CSVTests
 
     <Fact>
     Public Sub L5_RecordRules()
-        ' A line break inside quotes keeps the record whole; the CR LF comes back with the LF doubled.
+        ' A line break inside quotes keeps the record whole and comes back as CR LF; a blank line keeps its place.
         Dim CSVFile As String = "a,""x" & vbCrLf & "y"",b" & vbCrLf & vbCrLf & "c"
         Assert.Equal(3, GlobalLibraryDLL.GetCSVRecordCountForCompleteCSVFileString(CSVFile))
-        Assert.Equal("a,""x" & vbCrLf & vbLf & "y"",b", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(0, CSVFile))
-        Assert.Equal(vbLf, GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(1, CSVFile))
-        Assert.Equal(vbLf & "c", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(2, CSVFile))
+        Assert.Equal("a,""x" & vbCrLf & "y"",b", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(0, CSVFile))
+        Assert.Equal("", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(1, CSVFile))
+        Assert.Equal("c", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(2, CSVFile))
+        Assert.Equal("a,""x" & vbCrLf & "y"",b", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(0, "a,""x" & vbCr & "y"",b" & vbCr & "c"))
         Assert.Equal("", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(3, CSVFile))
         Assert.Equal("", GlobalLibraryDLL.GetCSVRecord_A_ForCompleteCSVFileString_B(-1, CSVFile))
         Assert.Equal(1, GlobalLibraryDLL.GetCSVRecordCountForCompleteCSVFileString("a" & vbLf & "b"))

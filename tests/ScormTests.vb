@@ -28,9 +28,13 @@ Public Class ScormTests
         Assert.Equal("lang=en", Manifest12.GetElementsByTagName("adlcp:datafromlms")(0).InnerText)
         Assert.Equal("content/index.html", CType(Manifest12.GetElementsByTagName("resource")(0), XmlElement).GetAttribute("href"))
 
-        Dim Manifest2004 As XmlDocument = Parse(Scorm2004("Fire Safety", 75, CustomID:="Fire2004"))
+        Dim Manifest2004 As XmlDocument = Parse(Scorm2004("Fire Safety & You", 75, CustomID:="Fire2004"))
         Assert.Equal("manifest-Fire2004", Manifest2004.DocumentElement.GetAttribute("identifier"))
-        Assert.Equal("Fire Safety", Manifest2004.GetElementsByTagName("string")(0).InnerText)
+        Dim Titles As XmlNodeList = Manifest2004.SelectNodes("//*[local-name()='title']/*[local-name()='string']")
+        Assert.Equal(3, Titles.Count)
+        For Each Title As XmlNode In Titles
+            Assert.Equal("Fire Safety & You", Title.InnerText)
+        Next
         Assert.Equal("0.75", Manifest2004.GetElementsByTagName("imsss:minNormalizedMeasure")(0).InnerText)
         Assert.Equal("content/index.html", CType(Manifest2004.GetElementsByTagName("resource")(0), XmlElement).GetAttribute("href"))
     End Sub
