@@ -77,4 +77,27 @@ Public Class FileTests
         Assert.Equal("", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("C:\Data"))
     End Sub
 
+    <Fact>
+    Public Sub L3_UNCPathsOnMappedNetworkDrives()
+        ' The net.exe stand-in (stubs/NetUse), built beside the tests, lists the drives mapped in its folder.
+        Environment.SetEnvironmentVariable("PATH", OutputFolder & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Dim ConnectionsFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "NetworkConnections")
+        Directory.CreateDirectory(ConnectionsFolder)
+        Try
+            File.WriteAllText(Path.Combine(ConnectionsFolder, "Y"), "\\server\share")
+            File.WriteAllText(Path.Combine(ConnectionsFolder, "Z"), "\\server\share\dir")
+            ' A remote path longer than its column puts the network on a line of its own.
+            File.WriteAllText(Path.Combine(ConnectionsFolder, "W"), "\\fileserver\departments\sales")
+            Assert.Equal("Z:\a.txt", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\share\dir\a.txt"))
+            Assert.Equal("Y:\b.txt", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\share\b.txt"))
+            Assert.Equal("W:\q1.xls", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\fileserver\departments\sales\q1.xls"))
+            Assert.Equal("", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\other\b.txt"))
+        Finally
+            For Each Drive As String In {"W", "Y", "Z"}
+                File.Delete(Path.Combine(ConnectionsFolder, Drive))
+            Next
+        End Try
+        Assert.Equal("", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\share\b.txt"))
+    End Sub
+
 End Class
