@@ -289,11 +289,11 @@ Partial Module CommandLineSMTP
 
                                                                                                                         If arrCommandLineArgs(i).ToString.Trim.Length > 8 Then
                                                                                                                             If arrCommandLineArgs(i).ToString.Trim.ToLower.Substring(0, 8) = "/format:" Then
-                                                                                                                                ' The value is stored with its original case. The
-                                                                                                                                ' check below trims and lowercases it, so "HTML" and
-                                                                                                                                ' "Html" are accepted, and the dispatch at the send
-                                                                                                                                ' stage lowercases it again.
-                                                                                                                                strMessageFormat = arrCommandLineArgs(i).ToString.Trim.Substring(8, arrCommandLineArgs(i).ToString.Trim.Length - 8)
+                                                                                                                                ' The value is stored trimmed, with its original case.
+                                                                                                                                ' The check below lowercases it, so "HTML" and "Html"
+                                                                                                                                ' are accepted, and the dispatch at the send stage
+                                                                                                                                ' lowercases it again.
+                                                                                                                                strMessageFormat = arrCommandLineArgs(i).ToString.Trim.Substring(8, arrCommandLineArgs(i).ToString.Trim.Length - 8).Trim
 
                                                                                                                                 If strMessageFormat <> Nothing Then
                                                                                                                                     If strMessageFormat <> "" Then
@@ -1043,10 +1043,10 @@ Partial Module CommandLineSMTP
                                                                                                         ' option were found. The server, To and From are
                                                                                                         ' then checked in that order, and the first failure
                                                                                                         ' is the one reported. A username selects the
-                                                                                                        ' authenticated senders. Without one, blnUseSSL and
-                                                                                                        ' blnUseNTLM are never read, and only the format
-                                                                                                        ' chooses between the two unauthenticated senders,
-                                                                                                        ' which take no login.
+                                                                                                        ' authenticated senders. Without one, SSL or NTLM is
+                                                                                                        ' refused, since only the authenticated senders use
+                                                                                                        ' them, and the format chooses between the two
+                                                                                                        ' unauthenticated senders, which take no login.
                                                                                                         If blnInvalidOptionalParameterEncountered = False Then
                                                                                                             ' The server passes if any one of the three checks
                                                                                                             ' accepts it. Or is not short-circuiting in Visual
@@ -1233,6 +1233,11 @@ Partial Module CommandLineSMTP
                                                                                                                                 GlobalErrorLevelReturnCode = 1
                                                                                                                                 Console.Write(vbCrLf + vbCrLf + GetUsageMessageString() + vbCrLf + vbCrLf)
                                                                                                                             End If
+
+                                                                                                                        ElseIf blnUseSSL = True Or blnUseNTLM = True Then
+                                                                                                                            HandleCommandLineSMTPGeneralMessage("Invalid SSL/TLS/NTLM Combination.")
+                                                                                                                            GlobalErrorLevelReturnCode = 1
+                                                                                                                            Console.Write(vbCrLf + vbCrLf + GetUsageMessageString() + vbCrLf + vbCrLf)
 
                                                                                                                         ElseIf strMessageFormat.ToString.ToLower = "text" Then
                                                                                                                             'Send Unauthenticated Text Email

@@ -121,6 +121,7 @@ Public Class ProgramTests
             {Mandatory & " /format:pdf", "Invalid Message Format."},
             {Mandatory & " /port:8080", "Unsupported Port Number."},
             {Mandatory & " /username:bob", "Password required if Username specified."},
+            {Mandatory & " /usessl:yes", "Invalid SSL/TLS/NTLM Combination."},
             {Mandatory & " ""/attachment:C:\Missing.zip""", "Missing Attachment file."},
             {Mandatory.Replace("/smtpserver:localhost", "/smtpserver:bad..server"), "Invalid SMTP Server."},
             {Mandatory.Replace("/to:me@example.com", "/to:me.example.com"), "Invalid To email address."},
