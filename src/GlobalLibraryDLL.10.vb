@@ -31,8 +31,9 @@ Partial Public Class GlobalLibraryDLL
                                     If ReceivedFilename <> Nothing Then
                                         If ReceivedFilename <> "" Then
                                             If IsFilenameValid(ReceivedFilename) = True Then
-                                                ' This existence test is what keeps the function
-                                                ' from overwriting a file. The path is joined with a
+                                                ' This existence test, and opening the file with
+                                                ' CreateNew, keep the function from overwriting a
+                                                ' file. The path is joined with a
                                                 ' backslash here and again when the file is opened,
                                                 ' so both must be built the same way or the test and
                                                 ' the write would address different files.
@@ -153,7 +154,7 @@ Partial Public Class GlobalLibraryDLL
                                                                     'Write Array to File. 
                                                                     Dim OutboundFileStream As System.IO.FileStream
                                                                     Try
-                                                                        OutboundFileStream = New System.IO.FileStream((ReceivedDirectoryFullServerFilePath & "\" & ReceivedFilename), System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.Write)
+                                                                        OutboundFileStream = New System.IO.FileStream((ReceivedDirectoryFullServerFilePath & "\" & ReceivedFilename), System.IO.FileMode.CreateNew, System.IO.FileAccess.Write)
                                                                         ' Only the bytes actually read are written, not the
                                                                         ' whole buffer. An empty response body therefore
                                                                         ' still creates a zero-length file and returns True.
@@ -184,9 +185,11 @@ Partial Public Class GlobalLibraryDLL
 
                                                                 End Try
                                                             Else
+                                                                WebResponse.Close()
                                                                 DownloadRemoteFile_A_AndSaveInNativeFormatToFullServerFilePath_B_WithFilename_C_UsingUsername_D_AndPassword_E = False
                                                             End If
                                                         Else
+                                                            If WebResponse IsNot Nothing Then WebResponse.Close()
                                                             DownloadRemoteFile_A_AndSaveInNativeFormatToFullServerFilePath_B_WithFilename_C_UsingUsername_D_AndPassword_E = False
                                                         End If
                                                     Catch ex As Exception
@@ -616,11 +619,13 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                 'Send email and return boolean.
                                                                                                                                 Try
                                                                                                                                     ' SmtpMail.SmtpServer is Shared, so its value is
-                                                                                                                                    ' process-wide. It is set right before Send so that
-                                                                                                                                    ' this message uses the server passed in, and other
-                                                                                                                                    ' callers in the same process read the same setting.
-                                                                                                                                    System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                                    System.Web.Mail.SmtpMail.Send(VBMailMessage)
+                                                                                                                                    ' process-wide. It is set right before Send, under a
+                                                                                                                                    ' lock that every sender here takes, so that this
+                                                                                                                                    ' message uses the server passed in.
+                                                                                                                                    SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                                        System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                                        System.Web.Mail.SmtpMail.Send(VBMailMessage)
+                                                                                                                                    End SyncLock
                                                                                                                                     ' True only means Send raised no exception. It does
                                                                                                                                     ' not confirm delivery.
                                                                                                                                     SendAuthenticatedPlainTextEmailToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M = True

@@ -208,8 +208,10 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                 ' its value is process-wide. It is set immediately
                                                                                                                 ' before each send so this call uses the server it
                                                                                                                 ' was given.
-                                                                                                                SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                SmtpMail.Send(SMTPMailMessage)
+                                                                                                                SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                    SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                    SmtpMail.Send(SMTPMailMessage)
+                                                                                                                End SyncLock
                                                                                                                 ReturnValue = True
                                                                                                             Catch ex As Exception
                                                                                                                 ReturnValue = False
@@ -414,6 +416,7 @@ Partial Public Class GlobalLibraryDLL
                     ' cannot leave net.exe blocked while this method waits for it to exit.
                     UsedConnectionsListString = NETProcess.StandardOutput.ReadToEnd
                     NETProcess.WaitForExit()
+                    NETProcess.Dispose()
                 Catch ex As Exception
                     ' If net.exe cannot start or be read, the empty output makes the method return
                     ' "".
@@ -514,7 +517,8 @@ Partial Public Class GlobalLibraryDLL
                                                             If GlobalLibraryDLL.IsFilePathValid(LocalFilePath) = True Then
                                                                 If UNCFilePath <> Nothing AndAlso UNCFilePath <> "" Then
                                                                     If GlobalLibraryDLL.IsUNCPathValid(UNCFilePath) = True Then
-                                                                        If ReceivedUNCFilePath.ToLower.IndexOf(UNCFilePath.ToLower) <> -1 Then
+                                                                        ' The share must begin the path and end at a backslash or at its end.
+                                                                        If (ReceivedUNCFilePath & "\").ToLower.StartsWith(UNCFilePath.ToLower & "\") Then
                                                                             If ReturnValue = "" Then
                                                                                 ReturnValue = LocalFilePath & ReceivedUNCFilePath.Substring(UNCFilePath.Length, ReceivedUNCFilePath.Length - UNCFilePath.Length)
                                                                             Else
@@ -642,9 +646,11 @@ Partial Public Class GlobalLibraryDLL
                             ThisStream.Close()
                             ThisHttpWebResponse.Close()
                         Else
+                            ThisHttpWebResponse.Close()
                             ReturnedFile = ""
                         End If
                     Else
+                        If ThisHttpWebResponse IsNot Nothing Then ThisHttpWebResponse.Close()
                         ReturnedFile = ""
                     End If
                 Catch ex As Exception

@@ -699,15 +699,17 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                 Try
                                                                                                                                     ' SmtpMail.SmtpServer is a Shared setting used by
                                                                                                                                     ' every sender in the process, so it is set
-                                                                                                                                    ' immediately before Send. Callers on other threads
-                                                                                                                                    ' that set a different server share this same
-                                                                                                                                    ' setting.
-                                                                                                                                    System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                                    ' Send raises an exception for connection, SSL,
-                                                                                                                                    ' authentication or server refusal errors, and all
-                                                                                                                                    ' of these give False. True means the server
-                                                                                                                                    ' accepted the message, not that it was delivered.
-                                                                                                                                    System.Web.Mail.SmtpMail.Send(CurrentMail)
+                                                                                                                                    ' immediately before Send, under a lock that every
+                                                                                                                                    ' sender here takes, so that callers on other
+                                                                                                                                    ' threads cannot change it in between.
+                                                                                                                                    SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                                        System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                                        ' Send raises an exception for connection, SSL,
+                                                                                                                                        ' authentication or server refusal errors, and all
+                                                                                                                                        ' of these give False. True means the server
+                                                                                                                                        ' accepted the message, not that it was delivered.
+                                                                                                                                        System.Web.Mail.SmtpMail.Send(CurrentMail)
+                                                                                                                                    End SyncLock
                                                                                                                                     FoundBoolean = True
                                                                                                                                 Catch ex As Exception
                                                                                                                                     FoundBoolean = False

@@ -261,8 +261,10 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                     ' APPLIES TO THE WHOLE PROCESS. IT IS SET JUST
                                                                                                                                     ' BEFORE EACH SEND AND KEEPS THIS VALUE AFTER THE
                                                                                                                                     ' CALL RETURNS.
-                                                                                                                                    System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                                    System.Web.Mail.SmtpMail.Send(MyNewHTMLMailMessage)
+                                                                                                                                    SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                                        System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                                        System.Web.Mail.SmtpMail.Send(MyNewHTMLMailMessage)
+                                                                                                                                    End SyncLock
                                                                                                                                     ' TRUE IS SET ONLY AFTER SEND RETURNS. A SEND
                                                                                                                                     ' EXCEPTION LEAVES THE RESULT FALSE.
                                                                                                                                     ReturnValue = True

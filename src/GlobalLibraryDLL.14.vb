@@ -320,13 +320,14 @@ Partial Public Class GlobalLibraryDLL
 
                                                                                                                                     ' SmtpMail.SmtpServer is a shared property. The
                                                                                                                                     ' value set here applies to every send in the
-                                                                                                                                    ' process until it is set again, so calls using
-                                                                                                                                    ' different servers at the same time can affect each
-                                                                                                                                    ' other.
-                                                                                                                                    SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                                    ' Send returns nothing on success. Success is
-                                                                                                                                    ' inferred only from the absence of an exception.
-                                                                                                                                    SmtpMail.Send(objMailMessage)
+                                                                                                                                    ' process until it is set again, so it is set and
+                                                                                                                                    ' used under a lock that every sender here takes.
+                                                                                                                                    SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                                        SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                                        ' Send returns nothing on success. Success is
+                                                                                                                                        ' inferred only from the absence of an exception.
+                                                                                                                                        SmtpMail.Send(objMailMessage)
+                                                                                                                                    End SyncLock
 
                                                                                                                                     ReturnValueToCaller = True
 

@@ -224,8 +224,10 @@ Partial Public Class GlobalLibraryDLL
                                                                                                 If AttachmentsOkayToAdd Then
                                                                                                     Try
                                                                                                         'Send the email:-
-                                                                                                        SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                        SmtpMail.Send(MailMessage)
+                                                                                                        SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                            SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                            SmtpMail.Send(MailMessage)
+                                                                                                        End SyncLock
                                                                                                         ' This is set only after Send returns without an
                                                                                                         ' exception. True means the SMTP call succeeded, not
                                                                                                         ' that the message was delivered.

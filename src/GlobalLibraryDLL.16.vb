@@ -319,8 +319,10 @@ Partial Public Class GlobalLibraryDLL
                 Try
                     ' SmtpServer is a shared (static) property used by every caller in the
                     ' process, so it is set immediately before each Send.
-                    System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                    System.Web.Mail.SmtpMail.Send(NewMailMessage)
+                    SyncLock GetType(System.Web.Mail.SmtpMail)
+                        System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                        System.Web.Mail.SmtpMail.Send(NewMailMessage)
+                    End SyncLock
                     ' This is the only place the result becomes True.
                     SendSSLAuthenticatedPlainTextEmailUsingNTLMToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M = True
                 Catch SendEmailMessageToEmailRecipientException As Exception

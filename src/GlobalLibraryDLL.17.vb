@@ -277,8 +277,10 @@ Partial Public Class GlobalLibraryDLL
                                         ' SmtpServer is a Shared property used by every
                                         ' SmtpMail.Send in the process, so it is set right before
                                         ' this Send rather than once elsewhere.
-                                        SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                        SmtpMail.Send(MessageEmail)
+                                        SyncLock GetType(System.Web.Mail.SmtpMail)
+                                            SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                            SmtpMail.Send(MessageEmail)
+                                        End SyncLock
                                         ' True is set only after Send returns without an
                                         ' exception. Every other path leaves the result False.
                                         ToSubmittedProcessorEmailDetailsAreCorrect = True

@@ -103,6 +103,7 @@ Partial Public Class GlobalLibraryDLL
                                             'Something went wrong while trying to create an EventSource
                                             ReturnBoolean = False
                                         End If
+                                        ApplicationEventLog.Close()
                                     Catch ex As Exception
                                         'Something went wrong while trying to perform some action or actions in a Try statement
                                         ReturnBoolean = False

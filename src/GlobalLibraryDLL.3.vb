@@ -369,8 +369,10 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                 ' in the process until it is set again. It is set
                                                                                                                 ' just before the send so that this message always
                                                                                                                 ' uses the server passed in.
-                                                                                                                SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                SmtpMail.Send(ReturnMailMessage)
+                                                                                                                SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                    SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                    SmtpMail.Send(ReturnMailMessage)
+                                                                                                                End SyncLock
                                                                                                                 ' True means the server set above accepted the
                                                                                                                 ' message through SmtpMail.Send without an
                                                                                                                 ' exception.

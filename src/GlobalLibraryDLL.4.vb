@@ -201,9 +201,9 @@ Public Shared Function StartWindowsService(ByVal ReceivedServiceName As String) 
 			Try
 				Dim sc As New ServiceProcess.ServiceController(ReceivedServiceName)
 				sc.Start()
-				' This overload has no timeout, so the call blocks until the service reports
-				' Running.
-				sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
+				' The wait ends after 30 seconds, the time Windows gives a service to start; a
+				' service still not Running then throws a TimeoutException, giving False.
+				sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
 				sc.Dispose()
 				' Compared in lower case against the enum name. An empty string from a failed
 				' status read gives False.
@@ -241,8 +241,8 @@ Public Shared Function StopWindowsService(ByVal ReceivedServiceName As String) A
 			Try
 				Dim sc As New ServiceProcess.ServiceController(ReceivedServiceName)
 				sc.Stop()
-				' No timeout here either; the call blocks until Stopped is reported.
-				sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+				' The same 30-second wait, for Stopped.
+				sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
 				sc.Dispose()
 				If GetStatusOfWindowsService(ReceivedServiceName).ToString.Trim.ToLower = "stopped" Then
 					ReturnData = True
@@ -508,7 +508,7 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 														ReturnData &= "" & vbCrLf
 														ReturnData &= vbTab & "<resources>"
 														ReturnData &= "" & vbCrLf
-														ReturnData &= vbTab & vbTab & "<resource identifier=""res-" & ReceivedCustomSCOIDString & """ type=""webcontent"" adlcp:scormtype=""sco"" href=""" & ReceivedLaunchPageRelativeFilePath & """>"
+														ReturnData &= vbTab & vbTab & "<resource identifier=""res-" & ReceivedCustomSCOIDString & """ type=""webcontent"" adlcp:scormtype=""sco"" href=""" & CompleteHTMLEncode(ReceivedLaunchPageRelativeFilePath) & """>"
 														ReturnData &= "" & vbCrLf
 														ReturnData &= vbTab & vbTab & vbTab & "<metadata>"
 														ReturnData &= "" & vbCrLf

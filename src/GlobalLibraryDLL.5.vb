@@ -103,6 +103,13 @@ Partial Public Class GlobalLibraryDLL
 
                                             Next
 
+                                            ' A quote that is never closed leaves the rest of the text as one last field
+                                            ' and makes the whole record yield an empty result.
+                                            If FoundFieldEndQuote = False Then
+                                                CSVFields.Add(CSVRecordFormattedForParsing.Substring(0, CSVRecordFormattedForParsing.Length - 1))
+                                                CSVRecordEndsInMultipleFieldsFormat = True
+                                            End If
+
                                             ' Cuts the field just added and its following comma
                                             ' from the front of the text, using that field's
                                             ' length.
@@ -321,6 +328,13 @@ Partial Public Class GlobalLibraryDLL
                                     End If
 
                                 Next
+
+                                ' A quote that is never closed leaves the rest of the text as one last field
+                                ' and makes the count 0, as for a broken record.
+                                If FoundFieldEndQuote = False Then
+                                    CSVFields.Add(CSVRecordFormattedForParsing.Substring(0, CSVRecordFormattedForParsing.Length - 1))
+                                    CSVRecordEndsInMultipleFieldsFormat = True
+                                End If
 
                                 CSVRecordFormattedForParsing = CSVRecordFormattedForParsing.Substring(CSVFields.Item(CSVFields.Count - 1).Length + 1, (CSVRecordFormattedForParsing.Length - (CSVFields.Item(CSVFields.Count - 1).Length + 1)))
 

@@ -885,13 +885,17 @@ Partial Public Class GlobalLibraryDLL
 
             Try
                 ' GetResponse raises an exception for error statuses such as 404, as well as for
-                ' timeouts and network failures, so all of those come back as 500. Redirects are
-                ' followed by default, so the code reported is that of the final response.
+                ' timeouts and network failures. An error status comes back as its own code, read
+                ' from the exception's response; the other failures come back as 500. Redirects
+                ' are followed by default, so the code reported is that of the final response.
                 Dim TempHttpWebResponse As System.Net.HttpWebResponse = CType(TempHttpWebRequest.GetResponse(), System.Net.HttpWebResponse)
                 ' StatusCode is an enumeration whose values are the numeric HTTP codes, so an OK
                 ' response becomes 200.
                 HTTPStatusCodeAsIntegerValue = CInt(TempHttpWebResponse.StatusCode)
                 TempHttpWebResponse.Close()
+            Catch excep As System.Net.WebException When excep.Response IsNot Nothing
+                HTTPStatusCodeAsIntegerValue = CInt(CType(excep.Response, System.Net.HttpWebResponse).StatusCode)
+                excep.Response.Close()
             Catch excep As Exception
                 HTTPStatusCodeAsIntegerValue = 500
             End Try

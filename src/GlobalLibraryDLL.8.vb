@@ -133,9 +133,9 @@ Partial Public Class GlobalLibraryDLL
         If ReceivedSQLServerInstanceName <> Nothing Then
             If ReceivedSQLServerInstanceName <> "" Then
                 ' Surrounding whitespace is trimmed before the checks, so the 16-character cap
-                ' applies to the trimmed name.
+                ' applies to the trimmed name, and a name of whitespace alone is refused.
                 ReceivedSQLServerInstanceName = ReceivedSQLServerInstanceName.ToLower.Trim
-                If ReceivedSQLServerInstanceName.Length <= 16 Then
+                If ReceivedSQLServerInstanceName <> "" AndAlso ReceivedSQLServerInstanceName.Length <= 16 Then
                     ' The first character must pass IsCharacterAnAlphaCharacter or be an
                     ' underscore. Digits and "$" are accepted only after it.
                     If IsCharacterAnAlphaCharacter(ReceivedSQLServerInstanceName.Substring(0, 1)) = True Or ReceivedSQLServerInstanceName.Substring(0, 1) = "_" Then

@@ -225,6 +225,12 @@ Partial Public Class GlobalLibraryDLL
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<title>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<string language=""en"">" & CompleteHTMLEncode(ReceivedSCOTitle) & "</string>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "</title>"
+                                                            If ReceivedLaunchData <> "" Then
+                                                                ' The same CDATA rule applies: the launch data must
+                                                                ' not contain "]]>". Empty launch data drops the
+                                                                ' element, and Nothing was turned away earlier.
+                                                                ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<adlcp:dataFromLMS><![CDATA[" & ReceivedLaunchData & "]]></adlcp:dataFromLMS>"
+                                                            End If
                                                             ' Only scores 0 to 100 add a sequencing objective. A
                                                             ' score of -1, or any score above 100 that got past
                                                             ' the range check, leaves the block out so that no
@@ -253,17 +259,11 @@ Partial Public Class GlobalLibraryDLL
                                                                 ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "</imsss:objectives>"
                                                                 ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "</imsss:sequencing>"
                                                             End If
-                                                            If ReceivedLaunchData <> "" Then
-                                                                ' The same CDATA rule applies: the launch data must
-                                                                ' not contain "]]>". Empty launch data drops the
-                                                                ' element, and Nothing was turned away earlier.
-                                                                ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<adlcp:datafromlms><![CDATA[" & ReceivedLaunchData & "]]></adlcp:datafromlms>"
-                                                            End If
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & "</item>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & "</organization>"
                                                             ManifestFileString &= vbCrLf & vbTab & "</organizations>"
                                                             ManifestFileString &= vbCrLf & vbTab & "<resources>"
-                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & "<resource identifier=""res-" & ReceivedCustomSCOIDString & """ type=""webcontent"" adlcp:scormType=""sco"" href=""" & ReceivedLaunchPageRelativeFilePath & """>"
+                                                            ManifestFileString &= vbCrLf & vbTab & vbTab & "<resource identifier=""res-" & ReceivedCustomSCOIDString & """ type=""webcontent"" adlcp:scormType=""sco"" href=""" & CompleteHTMLEncode(ReceivedLaunchPageRelativeFilePath) & """>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & "<metadata>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<schema>ADL SCORM</schema>"
                                                             ManifestFileString &= vbCrLf & vbTab & vbTab & vbTab & vbTab & "<schemaversion>2004 4th Edition</schemaversion>"

@@ -1383,10 +1383,12 @@ Partial Public Class GlobalLibraryDLL
                                                                                                             Try
 
                                                                                                                 'Set the SMTP Server
-                                                                                                                SmtpMail.SmtpServer = ReceivedSMTPServerAddress
+                                                                                                                SyncLock GetType(System.Web.Mail.SmtpMail)
+                                                                                                                    SmtpMail.SmtpServer = ReceivedSMTPServerAddress
 
-                                                                                                                'send an E-mail to the member
-                                                                                                                SmtpMail.Send(myMessage)
+                                                                                                                    'send an E-mail to the member
+                                                                                                                    SmtpMail.Send(myMessage)
+                                                                                                                End SyncLock
 
                                                                                                                 'Set the result to true
                                                                                                                 myEmailSent = True

@@ -5,7 +5,8 @@
 '
 ' Each service is a file in one folder, ~/.local/share/ServiceControlManager, named after the service
 ' and holding its status name ("Stopped", "Running", ...). Writing such a file sets up a service; the
-' state lasts between calls and runs.
+' state lasts between calls and runs. A second line "Hangs" makes a service that never finishes
+' starting or stopping: Start leaves it StartPending and Stop leaves it StopPending.
 Imports System.IO
 Imports System.Threading
 
@@ -43,23 +44,32 @@ Namespace ServiceProcess
         Public ReadOnly Property Status As ServiceControllerStatus
             Get
                 If Not File.Exists(ServiceFile) Then Throw New InvalidOperationException("Service " & ServiceName & " was not found on computer '.'.")
-                Return CType([Enum].Parse(GetType(ServiceControllerStatus), File.ReadAllText(ServiceFile).Trim()), ServiceControllerStatus)
+                Return CType([Enum].Parse(GetType(ServiceControllerStatus), File.ReadAllLines(ServiceFile)(0).Trim()), ServiceControllerStatus)
             End Get
         End Property
 
         Public Sub Start()
             If Status <> ServiceControllerStatus.Stopped Then Throw New InvalidOperationException("Cannot start service " & ServiceName & ": it is not stopped.")
-            File.WriteAllText(ServiceFile, ServiceControllerStatus.Running.ToString())
+            SetStatus(ServiceControllerStatus.Running, ServiceControllerStatus.StartPending)
         End Sub
 
         Public Sub [Stop]()
             If Status <> ServiceControllerStatus.Running Then Throw New InvalidOperationException("Cannot stop service " & ServiceName & ": it is not running.")
-            File.WriteAllText(ServiceFile, ServiceControllerStatus.Stopped.ToString())
+            SetStatus(ServiceControllerStatus.Stopped, ServiceControllerStatus.StopPending)
         End Sub
 
-        ''' <summary>Waits, with no time limit, until the service has the status.</summary>
-        Public Sub WaitForStatus(ByVal DesiredStatus As ServiceControllerStatus)
+        ''' <summary>Writes the new status, or the pending one for a service that hangs, keeping the file's other lines.</summary>
+        Private Sub SetStatus(ByVal NewStatus As ServiceControllerStatus, ByVal PendingStatus As ServiceControllerStatus)
+            Dim Lines As String() = File.ReadAllLines(ServiceFile)
+            Lines(0) = If(Lines.Length > 1 AndAlso Lines(1).Trim() = "Hangs", PendingStatus, NewStatus).ToString()
+            File.WriteAllLines(ServiceFile, Lines)
+        End Sub
+
+        ''' <summary>Waits until the service has the status; past the timeout it throws, as the real one does.</summary>
+        Public Sub WaitForStatus(ByVal DesiredStatus As ServiceControllerStatus, ByVal Timeout As TimeSpan)
+            Dim Deadline As DateTime = DateTime.UtcNow + Timeout
             While Status <> DesiredStatus
+                If DateTime.UtcNow >= Deadline Then Throw New Global.System.ServiceProcess.TimeoutException("Time out has expired and the operation has not been completed.")
                 Thread.Sleep(250)
             End While
         End Sub

@@ -41,6 +41,9 @@ Public Class CSVTests
         Assert.Equal("b", GlobalLibraryDLL.GetCSVRecordField_A_ForCSVRecord_B(2, "a,""x" & vbCrLf & "y"",b"))
         Assert.Equal(0, GlobalLibraryDLL.GetCSVRecordFieldCountForCSVRecord("a,x" & vbCrLf & "y,b"))
         Assert.Equal("", GlobalLibraryDLL.GetCSVRecordField_A_ForCSVRecord_B(0, "a,x" & vbCrLf & "y,b"))
+        ' A quote that is never closed makes the record broken too.
+        Assert.Equal("", GlobalLibraryDLL.GetCSVRecordField_A_ForCSVRecord_B(0, "longfield,""abc"))
+        Assert.Equal(0, GlobalLibraryDLL.GetCSVRecordFieldCountForCSVRecord("a,""x,y"))
         Assert.Equal(0, GlobalLibraryDLL.GetCSVRecordFieldCountForCSVRecord(Nothing))
     End Sub
 

@@ -92,6 +92,7 @@ Public Class FileTests
             Assert.Equal("Y:\b.txt", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\share\b.txt"))
             Assert.Equal("W:\q1.xls", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\fileserver\departments\sales\q1.xls"))
             Assert.Equal("", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\other\b.txt"))
+            Assert.Equal("", GlobalLibraryDLL.GetFullServerFilePathForUNCPath("\\server\shareold\b.txt"))
         Finally
             For Each Drive As String In {"W", "Y", "Z"}
                 File.Delete(Path.Combine(ConnectionsFolder, Drive))

@@ -25,9 +25,9 @@ Public Class LibrarySendTests
     ''' <summary>Sends through the mode with valid arguments but for the ones given.</summary>
     Private Shared Function Send(ByVal SendMode As Mode, Optional ByVal ToAddress As String = "me@example.com", Optional ByVal ToName As String = "Jane Smith",
                                  Optional ByVal Importance As String = "High", Optional ByVal Attachments As ArrayList = Nothing,
-                                 Optional ByVal Username As String = "bob", Optional ByVal Password As String = "secret") As Boolean
+                                 Optional ByVal Username As String = "bob", Optional ByVal Password As String = "secret", Optional ByVal Server As String = "localhost") As Boolean
         Return SendMode.Send(ToAddress, ToName, "you@example.com", "John Doe", "reply@example.com", "Reply Desk", "Library " & SendMode.Name,
-                             Importance, "Body of " & SendMode.Name, "localhost", Attachments, Username, Password)
+                             Importance, "Body of " & SendMode.Name, Server, Attachments, Username, Password)
     End Function
 
     <Fact>
@@ -68,6 +68,21 @@ Public Class LibrarySendTests
             Next
             Assert.Empty(Port25.Received(0))
             Assert.Empty(Port443.Received(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub L1_SendsAtTheSameTimeEachUseTheirOwnServer()
+        ' The server setting is process-wide: while another caller keeps sending to 127.0.0.2, where
+        ' nothing listens, every send to localhost must still arrive there, and none of the other's.
+        Using Port25 As New SmtpStandIn(25), Port443 As New SmtpStandIn(443)
+            Dim Other As Task(Of Boolean()) = Task.Run(Function() Enumerable.Range(0, 100).Select(Function(i) Send(Modes(0), Server:="127.0.0.2")).ToArray())
+            For Round As Integer = 1 To 5
+                For Each SendMode As Mode In Modes
+                    Assert.True(Send(SendMode), SendMode.Name)
+                Next
+            Next
+            Assert.DoesNotContain(True, Other.Result)
         End Using
     End Sub
 

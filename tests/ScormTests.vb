@@ -36,6 +36,9 @@ Public Class ScormTests
             Assert.Equal("Fire Safety & You", Title.InnerText)
         Next
         Assert.Equal("0.75", Manifest2004.GetElementsByTagName("imsss:minNormalizedMeasure")(0).InnerText)
+        ' Launch data comes before the sequencing block, under SCORM 2004's element name.
+        Assert.Equal("adlcp:dataFromLMS", Manifest2004.GetElementsByTagName("imsss:sequencing")(0).PreviousSibling.Name)
+        Assert.Equal("lang=en", Manifest2004.GetElementsByTagName("imsss:sequencing")(0).PreviousSibling.InnerText)
         Assert.Equal("content/index.html", CType(Manifest2004.GetElementsByTagName("resource")(0), XmlElement).GetAttribute("href"))
     End Sub
 
@@ -60,6 +63,7 @@ Public Class ScormTests
             Assert.Equal("manifest-" & New String("a"c, 30), Parse(Manifest("Fire", 80, "index.html", New String("a"c, 40), "", "")).DocumentElement.GetAttribute("identifier"))
             Assert.Equal("", Manifest("Fire", 80, "index.html", "mod-1", "", ""))
             Assert.NotEqual("", Manifest("Fire", 80, "www.example.com/sco.html?lang=en", "", "", ""))
+            Assert.Equal("www.example.com/sco.html?lang=en&level=2", CType(Parse(Manifest("Fire", 80, "www.example.com/sco.html?lang=en&level=2", "", "", "")).GetElementsByTagName("resource")(0), XmlElement).GetAttribute("href"))
             Assert.Equal("", Manifest("Fire", 80, "/sco.html?lang=en", "", "", ""))
             Assert.Equal("", Manifest("Fire", 80, "content\index.html", "", "", ""))
             Assert.Equal("", Manifest(Nothing, 80, "index.html", "", "", ""))

@@ -32,4 +32,14 @@ Public Class ServiceTests
         Assert.False(GlobalLibraryDLL.StopWindowsService(Nothing))
     End Sub
 
+    <Fact>
+    Public Sub L10_ServiceThatNeverFinishesStartingOrStoppingGivesFalse()
+        ' The stand-in leaves a service marked Hangs pending; both functions give up after their 30-second wait.
+        Dim Starting As Task(Of Boolean) = Task.Run(Function() GlobalLibraryDLL.StartWindowsService(NewService("Stopped" & vbLf & "Hangs")))
+        Dim Stopping As Task(Of Boolean) = Task.Run(Function() GlobalLibraryDLL.StopWindowsService(NewService("Running" & vbLf & "Hangs")))
+        Assert.True(Task.WaitAll({Starting, Stopping}, TimeSpan.FromSeconds(90)))
+        Assert.False(Starting.Result)
+        Assert.False(Stopping.Result)
+    End Sub
+
 End Class

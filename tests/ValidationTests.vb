@@ -94,7 +94,7 @@ Public Class ValidationTests
         Check("IsDatabaseTableNameValid", False, " orders", "orders ", New String("a"c, 129))
         Check("IsDatabaseColumnNameValid", False, " price", "price ", New String("a"c, 129))
         Check("IsSQLServerInstanceNameValid", True, "_inst$1", "  SQLEXPRESS  ")
-        Check("IsSQLServerInstanceNameValid", False, "mydefault1", "MSSQLSERVER", "a-b", New String("a"c, 17))
+        Check("IsSQLServerInstanceNameValid", False, "mydefault1", "MSSQLSERVER", "a-b", New String("a"c, 17), "   ")
         Check("IsSQLServerNameWithSQLServerInstanceNameValid", True, "192.168.0.1\inst", "example.com\inst")
         Check("IsSQLServerNameWithSQLServerInstanceNameValid", False, "srv\inst\x", "\inst", "srv\", "srv\mssqlserver", "bad host\inst")
         Check("IsContentTypeValid", True, "application/vnd.ms-excel", "text/plain (x)")

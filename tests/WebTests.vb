@@ -55,8 +55,8 @@ Public Class WebTests
 
     <Fact>
     Public Sub L8_MissingPagesBadURLsAndExistingFiles()
-        ' An error status makes GetResponse throw, which the function reports as 500.
-        Assert.Equal(500, GlobalLibraryDLL.GetHTTPWebResponseStatusCodeForHTTPWebRequestURL(BaseURL & "missing.html"))
+        ' An error status makes GetResponse throw; the function reads the code from the exception's response.
+        Assert.Equal(404, GlobalLibraryDLL.GetHTTPWebResponseStatusCodeForHTTPWebRequestURL(BaseURL & "missing.html"))
         Assert.Equal(0, GlobalLibraryDLL.GetHTTPWebResponseStatusCodeForHTTPWebRequestURL("ftp://127.0.0.1/page.html"))
         Assert.Equal("", GlobalLibraryDLL.GetRemoteFile_A_InStringFormatUsingUsername_B_AndPassword_C(BaseURL & "missing.html", "", ""))
         Assert.Equal("", GlobalLibraryDLL.GetRemoteFile_A_InStringFormatUsingUsername_B_AndPassword_C("not a url", "", ""))
