@@ -7,9 +7,6 @@ Imports System.Net.Sockets
 
 Partial Module CommandLineSMTP
 
-    'Declare any Global variables.
-
-
 #Region "FUNCTION: CLSMTPSendAuthenticatedHTMLEmailToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M()"
 
     ''' <summary>
@@ -126,13 +123,13 @@ Partial Module CommandLineSMTP
                                                                                                                 If ReceivedAttachmentsArrayList.Item(ArrayCounter) <> "" Then
 
                                                                                                                     'Check the file path part of the item loaded from the ArrayList is valid.
-                                                                                                                    If GlobalLibraryDLL.IsFilePathValid(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter))) = True Then
+                                                                                                                    If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(ArrayCounter)) = True Then
 
                                                                                                                         'Check the last file part of the complete file path is valid.
-                                                                                                                        If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter)))) = True Then
+                                                                                                                        If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(ArrayCounter))) = True Then
 
                                                                                                                             'Check the file on the complete file path exists.
-                                                                                                                            If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter))) = True Then
+                                                                                                                            If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(ArrayCounter)) = True Then
 
                                                                                                                                 'BOF: Do nothing.     EOF: Do nothing.
 
@@ -291,20 +288,20 @@ Partial Module CommandLineSMTP
                                                                                                                                             If ReceivedAttachmentsArrayList.Item(ArrayCounter) <> "" Then
 
                                                                                                                                                 'Check the file path part of the item loaded from the ArrayList is valid.
-                                                                                                                                                If GlobalLibraryDLL.IsFilePathValid(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter))) = True Then
+                                                                                                                                                If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(ArrayCounter)) = True Then
 
                                                                                                                                                     'Check the last file part of the complete file path is valid.
-                                                                                                                                                    If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter)))) = True Then
+                                                                                                                                                    If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(ArrayCounter))) = True Then
 
                                                                                                                                                         'Check the file on the complete file path exists.
-                                                                                                                                                        If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter))) = True Then
+                                                                                                                                                        If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(ArrayCounter)) = True Then
 
                                                                                                                                                             'Add the attachment to the MailMessage and declare a Try/Catch statement.
                                                                                                                                                             Try
                                                                                                                                                                 ' Each MailAttachment is built from the path string.
                                                                                                                                                                 ' An exception for one file is caught here so the
                                                                                                                                                                 ' loop can go on, and only the flag records it.
-                                                                                                                                                                MyMailMessage.Attachments.Add(New MailAttachment(CStr(ReceivedAttachmentsArrayList.Item(ArrayCounter))))
+                                                                                                                                                                MyMailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList.Item(ArrayCounter)))
                                                                                                                                                             Catch ex As Exception
 
                                                                                                                                                                 'Set the "AreAttachmentsInvalid" flag.

@@ -9,51 +9,51 @@ Partial Module CommandLineSMTP
     Private Function CLSMTPSendAuthenticatedHTMLEmailUsingNTLMToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M(ByVal ReceivedToEmailAddress As String, ByVal ReceivedToDisplayName As String, ByVal ReceivedFromEmailAddress As String, ByVal ReceivedFromDisplayName As String, ByVal ReceivedReplyToEmailAddress As String, ByVal ReceivedReplyToDisplayName As String, ByVal ReceivedMessageSubject As String, ByVal ReceivedImportance As String, ByVal ReceivedMessageBodyString As String, ByVal ReceivedSMTPServerAddress As String, ByVal ReceivedAttachmentsArrayList As ArrayList, ByVal ReceivedUsername As String, ByVal ReceivedPassword As String) As Boolean
 
         'DECLARE FUNCTION BOOLEAN
-        Dim ItemsAreValid As Boolean = False
+        Dim EmailSent As Boolean = False
 
         'CHECK ALL PARAMETERS ARE AS EXPECTED
-        If ReceivedToEmailAddress = Nothing = False Then
-            ' IN VB A STRING COMPARED WITH = NOTHING IS TREATED AS "", SO THE LINE ABOVE ALREADY
-            ' REJECTS BOTH NULL AND EMPTY. THE EXPRESSION READS AS (X = NOTHING) = FALSE. EVERY
-            ' CHECK IN THIS CHAIN MUST PASS OR THE FUNCTION RETURNS FALSE WITHOUT SENDING.
-            If ReceivedToEmailAddress = "" = False Then
+        If ReceivedToEmailAddress <> Nothing Then
+            ' IN VB A STRING COMPARED WITH <> NOTHING IS TREATED AS "", SO THE LINE ABOVE ALREADY
+            ' REJECTS BOTH NULL AND EMPTY. EVERY CHECK IN THIS CHAIN MUST PASS OR THE FUNCTION
+            ' RETURNS FALSE WITHOUT SENDING.
+            If ReceivedToEmailAddress <> "" Then
                 If GlobalLibraryDLL.IsEmailAddressValid(ReceivedToEmailAddress) = True Then
                     ' DISPLAY NAMES USE ISNOT NOTHING RATHER THAN = NOTHING. A NULL NAME IS
                     ' REJECTED, BUT AN EMPTY NAME IS ALLOWED AND MEANS THE BARE ADDRESS IS USED.
                     If ReceivedToDisplayName IsNot Nothing Then
                         ' OR DOES NOT SHORT CIRCUIT, SO ISFORENAMESURNAMEVALID IS CALLED EVEN WHEN
                         ' THE NAME IS EMPTY. AN EMPTY NAME PASSES WHATEVER IT RETURNS.
-                        If GlobalLibraryDLL.IsForenameSurnameValid(ReceivedToDisplayName) = True Or ReceivedToDisplayName = "" = True Then
-                            If ReceivedFromEmailAddress = Nothing = False Then
-                                If ReceivedFromEmailAddress = "" = False Then
+                        If GlobalLibraryDLL.IsForenameSurnameValid(ReceivedToDisplayName) = True Or ReceivedToDisplayName = "" Then
+                            If ReceivedFromEmailAddress <> Nothing Then
+                                If ReceivedFromEmailAddress <> "" Then
                                     If GlobalLibraryDLL.IsEmailAddressValid(ReceivedFromEmailAddress) = True Then
                                         If ReceivedFromDisplayName IsNot Nothing Then
-                                            If GlobalLibraryDLL.IsForenameSurnameValid(ReceivedFromDisplayName) = True Or ReceivedFromDisplayName = "" = True Then
+                                            If GlobalLibraryDLL.IsForenameSurnameValid(ReceivedFromDisplayName) = True Or ReceivedFromDisplayName = "" Then
                                                 ' THE REPLY-TO ADDRESS MAY BE EMPTY BUT NOT NULL.
                                                 ' WHEN IT IS EMPTY NO REPLY-TO HEADER IS ADDED.
                                                 If ReceivedReplyToEmailAddress IsNot Nothing Then
-                                                    If GlobalLibraryDLL.IsEmailAddressValid(ReceivedReplyToEmailAddress) = True Or ReceivedReplyToEmailAddress = "" = True Then
+                                                    If GlobalLibraryDLL.IsEmailAddressValid(ReceivedReplyToEmailAddress) = True Or ReceivedReplyToEmailAddress = "" Then
                                                         ' THE REPLY-TO NAME MUST STILL BE NON NULL AND VALID
                                                         ' OR EMPTY, EVEN WHEN THE REPLY-TO ADDRESS IS EMPTY
                                                         ' AND THE NAME WILL NOT BE USED.
                                                         If ReceivedReplyToDisplayName IsNot Nothing Then
-                                                            If GlobalLibraryDLL.IsForenameSurnameValid(ReceivedReplyToDisplayName) = True Or ReceivedReplyToDisplayName = "" = True Then
+                                                            If GlobalLibraryDLL.IsForenameSurnameValid(ReceivedReplyToDisplayName) = True Or ReceivedReplyToDisplayName = "" Then
                                                                 ' THE SUBJECT MAY BE EMPTY BUT NOT NULL. AN EMPTY
                                                                 ' SUBJECT LEAVES THE MESSAGE SUBJECT UNSET.
                                                                 If ReceivedMessageSubject IsNot Nothing Then
                                                                     ' UNLIKE THE SUBJECT, THE BODY MUST BE NON EMPTY.
-                                                                    If ReceivedMessageBodyString = Nothing = False Then
-                                                                        If ReceivedMessageBodyString = "" = False Then
-                                                                            If ReceivedImportance = Nothing = False Then
-                                                                                If ReceivedImportance = "" = False Then
+                                                                    If ReceivedMessageBodyString <> Nothing Then
+                                                                        If ReceivedMessageBodyString <> "" Then
+                                                                            If ReceivedImportance <> Nothing Then
+                                                                                If ReceivedImportance <> "" Then
                                                                                     ' IMPORTANCE IS TRIMMED AND LOWER CASED BEFORE
                                                                                     ' COMPARING, SO " High " IS ACCEPTED. ONLY LOW,
                                                                                     ' NORMAL AND HIGH PASS.
                                                                                     If ReceivedImportance.Trim.ToLower = "low" Or ReceivedImportance.Trim.ToLower = "normal" Or ReceivedImportance.Trim.ToLower = "high" Then
                                                                                         ' THE SERVER ADDRESS IS ONLY CHECKED FOR NULL OR
                                                                                         ' EMPTY. ITS FORMAT IS NOT CHECKED HERE.
-                                                                                        If ReceivedSMTPServerAddress = Nothing = False Then
-                                                                                            If ReceivedSMTPServerAddress = "" = False Then
+                                                                                        If ReceivedSMTPServerAddress <> Nothing Then
+                                                                                            If ReceivedSMTPServerAddress <> "" Then
 
                                                                                                 'DECLARE BOOLEAN
                                                                                                 Dim AllAttachmentsAreValid As Boolean = False
@@ -116,77 +116,77 @@ Partial Module CommandLineSMTP
                                                                                                 ' PASSWORD. A BAD FILE RETURNS FALSE EVEN WHEN THE
                                                                                                 ' CREDENTIALS ARE ALSO MISSING.
                                                                                                 If AllAttachmentsAreValid = True Then
-                                                                                                    If ReceivedUsername = Nothing = False Then
-                                                                                                        If ReceivedUsername = "" = False Then
+                                                                                                    If ReceivedUsername <> Nothing Then
+                                                                                                        If ReceivedUsername <> "" Then
                                                                                                             ' THE USERNAME MAY NOT CONTAIN A SPACE, TAB, CR OR
                                                                                                             ' LF ANYWHERE, NOT ONLY AT THE ENDS. OTHER
                                                                                                             ' WHITESPACE CHARACTERS ARE NOT CHECKED. THE
                                                                                                             ' PASSWORD BELOW HAS NO SUCH LIMIT AND ONLY HAS TO
                                                                                                             ' BE NON EMPTY.
                                                                                                             If ReceivedUsername.IndexOf(" ") = -1 And ReceivedUsername.IndexOf(vbTab) = -1 And ReceivedUsername.IndexOf(vbCrLf) = -1 And ReceivedUsername.IndexOf(vbCr) = -1 And ReceivedUsername.IndexOf(vbLf) = -1 Then
-                                                                                                                If ReceivedPassword = Nothing = False Then
-                                                                                                                    If ReceivedPassword = "" = False Then
+                                                                                                                If ReceivedPassword <> Nothing Then
+                                                                                                                    If ReceivedPassword <> "" Then
                                                                                                                         Try
 
                                                                                                                             'STORE ASP MAIL MESSAGE DETAILS IN EMAIL OBJECT
-                                                                                                                            Dim NewAspEmailMessageObject As New System.Web.Mail.MailMessage
+                                                                                                                            Dim NewMailMessageObject As New System.Web.Mail.MailMessage
 
                                                                                                                             If Not ReceivedToDisplayName = "" Then
-                                                                                                                                NewAspEmailMessageObject.To = ReceivedToDisplayName & " <" & ReceivedToEmailAddress & ">"
+                                                                                                                                NewMailMessageObject.To = ReceivedToDisplayName & " <" & ReceivedToEmailAddress & ">"
                                                                                                                             Else
-                                                                                                                                NewAspEmailMessageObject.To = ReceivedToEmailAddress
+                                                                                                                                NewMailMessageObject.To = ReceivedToEmailAddress
                                                                                                                             End If
 
                                                                                                                             If Not ReceivedFromDisplayName = "" Then
-                                                                                                                                NewAspEmailMessageObject.From = ReceivedFromDisplayName & " <" & ReceivedFromEmailAddress & ">"
+                                                                                                                                NewMailMessageObject.From = ReceivedFromDisplayName & " <" & ReceivedFromEmailAddress & ">"
                                                                                                                             Else
-                                                                                                                                NewAspEmailMessageObject.From = ReceivedFromEmailAddress
+                                                                                                                                NewMailMessageObject.From = ReceivedFromEmailAddress
                                                                                                                             End If
 
                                                                                                                             ' A REPLY-TO DISPLAY NAME WITHOUT A REPLY-TO ADDRESS
                                                                                                                             ' IS IGNORED.
                                                                                                                             If Not ReceivedReplyToEmailAddress = "" Then
                                                                                                                                 If Not ReceivedReplyToDisplayName = "" Then
-                                                                                                                                    NewAspEmailMessageObject.Headers.Add("Reply-To", ReceivedReplyToDisplayName & " <" & ReceivedReplyToEmailAddress & ">")
+                                                                                                                                    NewMailMessageObject.Headers.Add("Reply-To", ReceivedReplyToDisplayName & " <" & ReceivedReplyToEmailAddress & ">")
                                                                                                                                 Else
-                                                                                                                                    NewAspEmailMessageObject.Headers.Add("Reply-To", ReceivedReplyToEmailAddress)
+                                                                                                                                    NewMailMessageObject.Headers.Add("Reply-To", ReceivedReplyToEmailAddress)
                                                                                                                                 End If
                                                                                                                             End If
 
                                                                                                                             ' EVERY MESSAGE CARRIES THIS FIXED X-MAILER HEADER.
-                                                                                                                            NewAspEmailMessageObject.Headers.Add("X-Mailer", "Command Line SMTP - www.mailtool.example")
+                                                                                                                            NewMailMessageObject.Headers.Add("X-Mailer", "Command Line SMTP - www.mailtool.example")
 
                                                                                                                             ' WHEN THE SUBJECT IS EMPTY THE MAILMESSAGE DEFAULT
                                                                                                                             ' IS KEPT.
                                                                                                                             If Not ReceivedMessageSubject = "" Then
-                                                                                                                                NewAspEmailMessageObject.Subject = ReceivedMessageSubject
+                                                                                                                                NewMailMessageObject.Subject = ReceivedMessageSubject
                                                                                                                             End If
 
                                                                                                                             'INPUT HTML EMAIL FORMAT
-                                                                                                                            NewAspEmailMessageObject.BodyFormat = System.Web.Mail.MailFormat.Html
+                                                                                                                            NewMailMessageObject.BodyFormat = System.Web.Mail.MailFormat.Html
 
                                                                                                                             If ReceivedImportance.Trim.ToLower = "low" Then
-                                                                                                                                NewAspEmailMessageObject.Priority = System.Web.Mail.MailPriority.Low
+                                                                                                                                NewMailMessageObject.Priority = System.Web.Mail.MailPriority.Low
                                                                                                                             ElseIf ReceivedImportance.Trim.ToLower = "normal" Then
-                                                                                                                                NewAspEmailMessageObject.Priority = System.Web.Mail.MailPriority.Normal
+                                                                                                                                NewMailMessageObject.Priority = System.Web.Mail.MailPriority.Normal
                                                                                                                             ElseIf ReceivedImportance.Trim.ToLower = "high" Then
-                                                                                                                                NewAspEmailMessageObject.Priority = System.Web.Mail.MailPriority.High
+                                                                                                                                NewMailMessageObject.Priority = System.Web.Mail.MailPriority.High
                                                                                                                             Else
-                                                                                                                                NewAspEmailMessageObject.Priority = System.Web.Mail.MailPriority.Normal
+                                                                                                                                NewMailMessageObject.Priority = System.Web.Mail.MailPriority.Normal
                                                                                                                             End If
 
                                                                                                                             ' THE BODY IS WRAPPED IN TWO NEWLINES ON EACH SIDE.
                                                                                                                             ' FOR EXAMPLE "<P>HI</P>" BECOMES CRLF CRLF
                                                                                                                             ' "<P>HI</P>" CRLF CRLF. IN AN HTML BODY THIS EXTRA
                                                                                                                             ' WHITESPACE DOES NOT CHANGE WHAT IS SHOWN.
-                                                                                                                            NewAspEmailMessageObject.Body = vbNewLine & vbNewLine & ReceivedMessageBodyString & vbNewLine & vbNewLine
+                                                                                                                            NewMailMessageObject.Body = vbNewLine & vbNewLine & ReceivedMessageBodyString & vbNewLine & vbNewLine
 
                                                                                                                             ' IN CDO THE SMTPAUTHENTICATE VALUE 2 SELECTS NTLM
                                                                                                                             ' AUTHENTICATION (0 IS ANONYMOUS AND 1 IS BASIC).
                                                                                                                             ' THE VALUE IS PASSED AS THE STRING "2".
-                                                                                                                            NewAspEmailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpauthenticate", "2")
-                                                                                                                            NewAspEmailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
-                                                                                                                            NewAspEmailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
+                                                                                                                            NewMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpauthenticate", "2")
+                                                                                                                            NewMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
+                                                                                                                            NewMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
 
                                                                                                                             'DECLARE FUNCTION BOOLEAN
                                                                                                                             Dim AttachmentsAreAllAdded As Boolean = False
@@ -221,7 +221,7 @@ Partial Module CommandLineSMTP
                                                                                                                                                                 ' AS FAILED. THE LOOP THEN GOES ON WITH THE
                                                                                                                                                                 ' REMAINING ITEMS. A FILE REMOVED BETWEEN THE CHECK
                                                                                                                                                                 ' ON THE LINE ABOVE AND THIS LINE ENDS HERE.
-                                                                                                                                                                NewAspEmailMessageObject.Attachments.Add(New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(CounterB)))
+                                                                                                                                                                NewMailMessageObject.Attachments.Add(New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(CounterB)))
 
                                                                                                                                                             Catch ExceptionObject As Exception
 
@@ -279,17 +279,17 @@ Partial Module CommandLineSMTP
                                                                                                                                         ' CDO DEFAULT PORT IS USED. FOR EXAMPLE 587 IS ADDED
                                                                                                                                         ' AS THE STRING "587". TOLOWER HAS NO EFFECT ON
                                                                                                                                         ' DIGITS.
-                                                                                                                                        NewAspEmailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpserverport", GlobalCommandLineSMTPPortNumber.ToString.ToLower)
+                                                                                                                                        NewMailMessageObject.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpserverport", GlobalCommandLineSMTPPortNumber.ToString.ToLower)
                                                                                                                                     End If
 
                                                                                                                                     'SET SMTP SERVER
                                                                                                                                     System.Web.Mail.SmtpMail.SmtpServer = ReceivedSMTPServerAddress
 
                                                                                                                                     'SEND EMAIL
-                                                                                                                                    System.Web.Mail.SmtpMail.Send(NewAspEmailMessageObject)
+                                                                                                                                    System.Web.Mail.SmtpMail.Send(NewMailMessageObject)
 
                                                                                                                                     'SET FUNCTION TO TRUE
-                                                                                                                                    ItemsAreValid = True
+                                                                                                                                    EmailSent = True
 
                                                                                                                                 Catch ExceptionObject As Exception
 
@@ -309,107 +309,107 @@ Partial Module CommandLineSMTP
                                                                                                                                     End If
 
                                                                                                                                     'SET FUNCTION TO FALSE
-                                                                                                                                    ItemsAreValid = False
+                                                                                                                                    EmailSent = False
                                                                                                                                 End Try
                                                                                                                             Else
                                                                                                                                 ' AN ATTACHMENT FAILURE IN THE SECOND PASS RETURNS
                                                                                                                                 ' FALSE WITHOUT SETTING GLOBALSERVERRESPONSESTRING.
-                                                                                                                                ItemsAreValid = False
+                                                                                                                                EmailSent = False
                                                                                                                             End If
                                                                                                                         Catch ExceptionObject As Exception
-                                                                                                                            ItemsAreValid = False
+                                                                                                                            EmailSent = False
                                                                                                                         End Try
                                                                                                                     Else
-                                                                                                                        ItemsAreValid = False
+                                                                                                                        EmailSent = False
                                                                                                                     End If
                                                                                                                 Else
-                                                                                                                    ItemsAreValid = False
+                                                                                                                    EmailSent = False
                                                                                                                 End If
                                                                                                             Else
-                                                                                                                ItemsAreValid = False
+                                                                                                                EmailSent = False
                                                                                                             End If
                                                                                                         Else
-                                                                                                            ItemsAreValid = False
+                                                                                                            EmailSent = False
                                                                                                         End If
                                                                                                     Else
-                                                                                                        ItemsAreValid = False
+                                                                                                        EmailSent = False
                                                                                                     End If
                                                                                                 Else
                                                                                                     ' REACHED WHEN ANY ATTACHMENT FAILED THE FIRST PASS
                                                                                                     ' OR THE LIST WAS EMPTY.
-                                                                                                    ItemsAreValid = False
+                                                                                                    EmailSent = False
                                                                                                 End If
                                                                                             Else
-                                                                                                ItemsAreValid = False
+                                                                                                EmailSent = False
                                                                                             End If
                                                                                         Else
-                                                                                            ItemsAreValid = False
+                                                                                            EmailSent = False
                                                                                         End If
                                                                                     Else
-                                                                                        ItemsAreValid = False
+                                                                                        EmailSent = False
                                                                                     End If
                                                                                 Else
-                                                                                    ItemsAreValid = False
+                                                                                    EmailSent = False
                                                                                 End If
                                                                             Else
-                                                                                ItemsAreValid = False
+                                                                                EmailSent = False
                                                                             End If
                                                                         Else
-                                                                            ItemsAreValid = False
+                                                                            EmailSent = False
                                                                         End If
                                                                     Else
-                                                                        ItemsAreValid = False
+                                                                        EmailSent = False
                                                                     End If
                                                                 Else
-                                                                    ItemsAreValid = False
+                                                                    EmailSent = False
                                                                 End If
                                                             Else
-                                                                ItemsAreValid = False
+                                                                EmailSent = False
                                                             End If
                                                         Else
-                                                            ItemsAreValid = False
+                                                            EmailSent = False
                                                         End If
                                                     Else
-                                                        ItemsAreValid = False
+                                                        EmailSent = False
                                                     End If
                                                 Else
-                                                    ItemsAreValid = False
+                                                    EmailSent = False
                                                 End If
                                             Else
-                                                ItemsAreValid = False
+                                                EmailSent = False
                                             End If
                                         Else
-                                            ItemsAreValid = False
+                                            EmailSent = False
                                         End If
                                     Else
-                                        ItemsAreValid = False
+                                        EmailSent = False
                                     End If
                                 Else
-                                    ItemsAreValid = False
+                                    EmailSent = False
                                 End If
                             Else
-                                ItemsAreValid = False
+                                EmailSent = False
                             End If
                         Else
-                            ItemsAreValid = False
+                            EmailSent = False
                         End If
                     Else
-                        ItemsAreValid = False
+                        EmailSent = False
                     End If
                 Else
-                    ItemsAreValid = False
+                    EmailSent = False
                 End If
             Else
-                ItemsAreValid = False
+                EmailSent = False
             End If
         Else
             ' EACH ELSE IN THIS CHAIN MATCHES ONE FAILED CHECK. ALL OF THEM RETURN FALSE WITHOUT A
             ' MESSAGE, SO THE CALLER CANNOT TELL WHICH INPUT WAS REJECTED.
-            ItemsAreValid = False
+            EmailSent = False
         End If
 
         'RETURN FUNCTION
-        Return ItemsAreValid
+        Return EmailSent
 
     End Function
 

@@ -5,8 +5,6 @@ Imports System.DirectoryServices
 Imports System.ServiceProcess
 
 Partial Module CommandLineSMTP
-    'Declare all global variables.
-
     'Code for function CLSMTPSendAuthenticatedPlainTextEmailToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M begins here.
     Private Function CLSMTPSendAuthenticatedPlainTextEmailToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M(ByVal ReceivedToEmailAddress As String, ByVal ReceivedToDisplayName As String, ByVal ReceivedFromEmailAddress As String, ByVal ReceivedFromDisplayName As String, ByVal ReceivedReplyToEmailAddress As String, ByVal ReceivedReplyToDisplayName As String, ByVal ReceivedMessageSubject As String, ByVal ReceivedImportance As String, ByVal ReceivedMessageBodyString As String, ByVal ReceivedSMTPServerAddress As String, ByVal ReceivedAttachmentsArrayList As ArrayList, ByVal ReceivedUsername As String, ByVal ReceivedPassword As String) As Boolean
         'This function sends an authenticated plain-text email to a specified destination email address.
@@ -86,12 +84,12 @@ Partial Module CommandLineSMTP
                                                                                             ' name shows up only as a send failure with a
                                                                                             ' recorded response.
                                                                                             If Not ReceivedSMTPServerAddress = "" Then
-                                                                                                'Set the FinishedCheckingAttachments value. 
-                                                                                                Dim FinishedCheckingAttachments As Boolean = False
+                                                                                                'Set the AttachmentsPassedChecks value. 
+                                                                                                Dim AttachmentsPassedChecks As Boolean = False
                                                                                                 'Check that the ReceivedAttachmentsArrayList variable is not corrupt.
                                                                                                 If Not ReceivedAttachmentsArrayList Is Nothing Then
                                                                                                     ' A list that exists but holds no items fails the
-                                                                                                    ' whole call, because FinishedCheckingAttachments
+                                                                                                    ' whole call, because AttachmentsPassedChecks
                                                                                                     ' stays False. Only a list that is Nothing means "no
                                                                                                     ' attachments". Callers that have nothing to attach
                                                                                                     ' must pass Nothing, not an empty ArrayList.
@@ -153,25 +151,25 @@ Partial Module CommandLineSMTP
                                                                                                         If AttachmentsArrayListCorrupt = True Then
                                                                                                             ' At least one item failed, so the call returns
                                                                                                             ' False without building or sending a message.
-                                                                                                            FinishedCheckingAttachments = False
+                                                                                                            AttachmentsPassedChecks = False
                                                                                                         Else
                                                                                                             ' Every item passed all of the checks, so the call
                                                                                                             ' goes on to check the username and password.
-                                                                                                            FinishedCheckingAttachments = True
+                                                                                                            AttachmentsPassedChecks = True
                                                                                                         End If
                                                                                                     Else
                                                                                                         ' A non-Nothing list with Count 0 ends here. The
                                                                                                         ' call returns False before the username, the
                                                                                                         ' password or any sending is reached.
-                                                                                                        FinishedCheckingAttachments = False
+                                                                                                        AttachmentsPassedChecks = False
                                                                                                     End If
                                                                                                 Else
                                                                                                     ' A Nothing list counts as checked, so the call goes
                                                                                                     ' on without attachments.
-                                                                                                    FinishedCheckingAttachments = True
+                                                                                                    AttachmentsPassedChecks = True
                                                                                                 End If
                                                                                                 'Check whether any of the attachments specified have caused errors and move on if possible.
-                                                                                                If FinishedCheckingAttachments = True Then
+                                                                                                If AttachmentsPassedChecks = True Then
                                                                                                     'Check that the ReceivedUsername variable is not corrupt.
                                                                                                     If Not ReceivedUsername = Nothing Then
                                                                                                         ' Same as the other required strings: Nothing and ""
@@ -272,7 +270,7 @@ Partial Module CommandLineSMTP
                                                                                                                             EmailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
 
                                                                                                                             'Set the Email Attachments fields (only if they has been specified).
-                                                                                                                            Dim FinishedSettingAttachments As Boolean = False
+                                                                                                                            Dim AttachmentsAllAdded As Boolean = False
                                                                                                                             ' The first pass already ran the same checks on
                                                                                                                             ' every item. They run again here, so a file that no
                                                                                                                             ' longer passes DoesFileExistAtFullServerFilePath by
@@ -352,22 +350,22 @@ Partial Module CommandLineSMTP
                                                                                                                                     If ErrorEncountered = True Then
                                                                                                                                         ' Some item could not be attached, so the call
                                                                                                                                         ' returns False and records no server response.
-                                                                                                                                        FinishedSettingAttachments = False
+                                                                                                                                        AttachmentsAllAdded = False
                                                                                                                                     Else
                                                                                                                                         ' Every item was attached, so the message can be
                                                                                                                                         ' sent.
-                                                                                                                                        FinishedSettingAttachments = True
+                                                                                                                                        AttachmentsAllAdded = True
                                                                                                                                     End If
                                                                                                                                 Else
                                                                                                                                     'The attachments list is empty.
-                                                                                                                                    FinishedSettingAttachments = False
+                                                                                                                                    AttachmentsAllAdded = False
                                                                                                                                 End If
                                                                                                                             Else
                                                                                                                                 'No attachments specified.
-                                                                                                                                FinishedSettingAttachments = True
+                                                                                                                                AttachmentsAllAdded = True
                                                                                                                             End If
                                                                                                                             'Check whether any attachments specified have caused errors and move on if possible.
-                                                                                                                            If FinishedSettingAttachments = True Then
+                                                                                                                            If AttachmentsAllAdded = True Then
                                                                                                                                 'Send the email.
                                                                                                                                 Try
                                                                                                                                     'Check whether a non-standard SMTP port number has been specified.

@@ -124,8 +124,8 @@ Partial Module CommandLineSMTP
         End If
 
         'Check attachment arraylist entries
-        Dim AnyInvalidAttachments As Boolean
-        AnyInvalidAttachments = False
+        Dim AllAttachmentsValid As Boolean
+        AllAttachmentsValid = False
         If ReceivedAttachmentsArrayList Is Nothing = False Then
             If ReceivedAttachmentsArrayList.Count > 0 Then
                 Dim Counter As Integer
@@ -166,23 +166,21 @@ Partial Module CommandLineSMTP
 
                 'If any invalid attachment files found then the ArrayList contents is invalid
                 If AnyInvalidAttachmentFiles = True Then
-                    ' The flag meaning is reversed from its name: any bad file sets it to False,
-                    ' which fails the check below.
-                    AnyInvalidAttachments = False
+                    AllAttachmentsValid = False
                 Else
-                    AnyInvalidAttachments = True
+                    AllAttachmentsValid = True
                 End If
             Else
-                AnyInvalidAttachments = False
+                AllAttachmentsValid = False
             End If
         Else
             'Arraylist is nothing so valid
-            AnyInvalidAttachments = True
+            AllAttachmentsValid = True
         End If
 
         ' True here means the attachments passed. A null list passes, but a non-null empty list
         ' fails. One null, blank, badly named or missing entry rejects the whole send.
-        If AnyInvalidAttachments = False Then
+        If AllAttachmentsValid = False Then
             Exit Function
         End If
 

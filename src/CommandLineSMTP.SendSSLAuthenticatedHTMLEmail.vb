@@ -61,26 +61,26 @@ Partial Module CommandLineSMTP
                                                                                                     ' attachments". Callers with nothing to attach must
                                                                                                     ' pass Nothing, or the whole send is refused.
                                                                                                     If ReceivedAttachmentsArrayList.Count > 0 Then
-                                                                                                        Dim ContinueCounter As Integer = 0
+                                                                                                        Dim AttachmentCounter As Integer = 0
                                                                                                         Dim ValidatorFailure As Boolean = False
                                                                                                         ' The loop has no early exit. Every entry is
                                                                                                         ' checked, and a single bad entry fails the whole
                                                                                                         ' list.
-                                                                                                        For ContinueCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
-                                                                                                            ' Entries are Object values read back with CStr, so
+                                                                                                        For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
+                                                                                                            ' Entries are Object values read back as strings, so
                                                                                                             ' each one must be a string path. A Nothing or empty
                                                                                                             ' entry fails the list.
-                                                                                                            If ReceivedAttachmentsArrayList.Item(ContinueCounter) <> Nothing Then
-                                                                                                                If ReceivedAttachmentsArrayList.Item(ContinueCounter) <> "" Then
-                                                                                                                    If GlobalLibraryDLL.IsFilePathValid(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter))) = True Then
+                                                                                                            If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> Nothing Then
+                                                                                                                If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> "" Then
+                                                                                                                    If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
                                                                                                                         ' Both the full path and the filename part must pass
                                                                                                                         ' their own checks before the file's existence is
                                                                                                                         ' tested.
-                                                                                                                        If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter)))) = True Then
+                                                                                                                        If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter))) = True Then
                                                                                                                             ' Existence is checked against the full path as
                                                                                                                             ' given. A relative path depends on the current
                                                                                                                             ' directory of the running process.
-                                                                                                                            If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter))) = False Then
+                                                                                                                            If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = False Then
                                                                                                                                 ValidatorFailure = True
                                                                                                                             End If
                                                                                                                         Else
@@ -179,23 +179,23 @@ Partial Module CommandLineSMTP
                                                                                                                             ' on a list that already passed once.
                                                                                                                             If ReceivedAttachmentsArrayList IsNot Nothing Then
                                                                                                                                 If ReceivedAttachmentsArrayList.Count > 0 Then
-                                                                                                                                    Dim ContinueCounter As Integer = 0
+                                                                                                                                    Dim AttachmentCounter As Integer = 0
                                                                                                                                     Dim ValidatorFailure As Boolean = False
-                                                                                                                                    For ContinueCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
-                                                                                                                                        If ReceivedAttachmentsArrayList.Item(ContinueCounter) <> Nothing Then
-                                                                                                                                            If ReceivedAttachmentsArrayList.Item(ContinueCounter) <> "" Then
-                                                                                                                                                If GlobalLibraryDLL.IsFilePathValid(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter))) = True Then
-                                                                                                                                                    If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter)))) = True Then
+                                                                                                                                    For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
+                                                                                                                                        If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> Nothing Then
+                                                                                                                                            If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> "" Then
+                                                                                                                                                If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
+                                                                                                                                                    If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter))) = True Then
                                                                                                                                                         ' Every check is repeated while attaching. An entry
                                                                                                                                                         ' that passed the first pass but fails now, for
                                                                                                                                                         ' example a file deleted in between, marks the set
                                                                                                                                                         ' as failed, and the message is not sent.
-                                                                                                                                                        If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter))) = True Then
+                                                                                                                                                        If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
                                                                                                                                                             Try
                                                                                                                                                                 ' Any exception from building the attachment is
                                                                                                                                                                 ' caught here and counts as a failed entry. It does
                                                                                                                                                                 ' not reach the outer Catch.
-                                                                                                                                                                SendSMTPMailMessageObject.Attachments.Add(New Web.Mail.MailAttachment(CStr(ReceivedAttachmentsArrayList.Item(ContinueCounter))))
+                                                                                                                                                                SendSMTPMailMessageObject.Attachments.Add(New Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(AttachmentCounter)))
                                                                                                                                                             Catch ExceptionObject As Exception
                                                                                                                                                                 ValidatorFailure = True
                                                                                                                                                             End Try

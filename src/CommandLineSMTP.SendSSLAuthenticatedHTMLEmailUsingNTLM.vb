@@ -7,15 +7,13 @@ Imports System.DirectoryServices
 
 Partial Module CommandLineSMTP
 
-    'Global variables
-
     'Send a SSL authenticated HTML email using the .NET framework
     Private Function CLSMTPSendSSLAuthenticatedHTMLEmailUsingNTLMToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M(ByVal ReceivedToEmailAddress As String, ByVal ReceivedToDisplayName As String, ByVal ReceivedFromEmailAddress As String, ByVal ReceivedFromDisplayName As String, ByVal ReceivedReplyToEmailAddress As String, ByVal ReceivedReplyToDisplayName As String, ByVal ReceivedMessageSubject As String, ByVal ReceivedImportance As String, ByVal ReceivedMessageBodyString As String, ByVal ReceivedSMTPServerAddress As String, ByVal ReceivedAttachmentsArrayList As ArrayList, ByVal ReceivedUsername As String, ByVal ReceivedPassword As String) As Boolean
 
         'Initialise variables
         Dim EmailSentBoolean As Boolean = False
 
-        'Valudate the input variables
+        'Validate the input variables
         If (ReceivedToEmailAddress <> Nothing) Then
             ' For a String, VB's <> treats Nothing as an empty string, so the test above and this
             ' one both reject both null and "". Every failed check in this chain returns False
@@ -64,7 +62,7 @@ Partial Module CommandLineSMTP
                                                                                         If (ReceivedSMTPServerAddress <> Nothing) Then
                                                                                             If (ReceivedSMTPServerAddress <> "") Then
                                                                                                 'Initialise variables
-                                                                                                Dim DirectorySafeBoolean As Boolean = False
+                                                                                                Dim AttachmentsSafeBoolean As Boolean = False
 
                                                                                                 'Validate the attachments
                                                                                                 If (ReceivedAttachmentsArrayList IsNot Nothing) Then
@@ -77,8 +75,8 @@ Partial Module CommandLineSMTP
                                                                                                         ' Every entry is checked without stopping at the
                                                                                                         ' first bad one. A single null, blank, invalid or
                                                                                                         ' missing path makes the whole list fail.
-                                                                                                        Dim DirectoryNotSafeBoolean = False
-                                                                                                        'Check the directory path is not NULL, blank, or does not contain a quantity of invalid characters
+                                                                                                        Dim AttachmentsNotSafeBoolean = False
+                                                                                                        'Check the attachment path is not NULL, blank, or does not contain a quantity of invalid characters
                                                                                                         For Counter1Integer = 0 To ReceivedAttachmentsArrayList.Count - 1 Step 1
                                                                                                             'Check the path is valid
                                                                                                             If (ReceivedAttachmentsArrayList.Item(Counter1Integer) <> Nothing) Then
@@ -91,38 +89,38 @@ Partial Module CommandLineSMTP
                                                                                                                         If (GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(Counter1Integer))) = True) Then
                                                                                                                             'Check the file exists
                                                                                                                             If (GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(Counter1Integer)) = False) Then
-                                                                                                                                DirectoryNotSafeBoolean = True
+                                                                                                                                AttachmentsNotSafeBoolean = True
                                                                                                                             End If
                                                                                                                         Else
-                                                                                                                            DirectoryNotSafeBoolean = True
+                                                                                                                            AttachmentsNotSafeBoolean = True
                                                                                                                         End If
                                                                                                                     Else
-                                                                                                                        DirectoryNotSafeBoolean = True
+                                                                                                                        AttachmentsNotSafeBoolean = True
                                                                                                                     End If
                                                                                                                 Else
-                                                                                                                    DirectoryNotSafeBoolean = True
+                                                                                                                    AttachmentsNotSafeBoolean = True
                                                                                                                 End If
                                                                                                             Else
-                                                                                                                DirectoryNotSafeBoolean = True
+                                                                                                                AttachmentsNotSafeBoolean = True
                                                                                                             End If
                                                                                                         Next
-                                                                                                        'Provide a success message if the directory path is safe
-                                                                                                        If (DirectoryNotSafeBoolean = True) Then
-                                                                                                            DirectorySafeBoolean = False
+                                                                                                        'Provide a success flag if the attachment paths are safe
+                                                                                                        If (AttachmentsNotSafeBoolean = True) Then
+                                                                                                            AttachmentsSafeBoolean = False
                                                                                                         Else
-                                                                                                            DirectorySafeBoolean = True
+                                                                                                            AttachmentsSafeBoolean = True
                                                                                                         End If
                                                                                                     Else
-                                                                                                        DirectorySafeBoolean = False
+                                                                                                        AttachmentsSafeBoolean = False
                                                                                                     End If
                                                                                                 Else
                                                                                                     ' No list at all counts as safe, and the message is
                                                                                                     ' sent without attachments.
-                                                                                                    DirectorySafeBoolean = True
+                                                                                                    AttachmentsSafeBoolean = True
                                                                                                 End If
 
-                                                                                                'Check the directory path is valid
-                                                                                                If (DirectorySafeBoolean = True) Then
+                                                                                                'Check the attachment paths are valid
+                                                                                                If (AttachmentsSafeBoolean = True) Then
                                                                                                     ' The username is checked only after the attachments
                                                                                                     ' pass. It must be non-empty and contain no space,
                                                                                                     ' tab, CR or LF.
@@ -144,19 +142,19 @@ Partial Module CommandLineSMTP
 
                                                                                                                             'Specify the to email address
                                                                                                                             If (ReceivedToDisplayName <> "") Then
-                                                                                                                                MailMessage.To() = ReceivedToDisplayName & "" & " <" & ReceivedToEmailAddress & ">"
+                                                                                                                                MailMessage.To = ReceivedToDisplayName & " <" & ReceivedToEmailAddress & ">"
                                                                                                                             Else
                                                                                                                                 ' Without a display name, the bare address is used.
-                                                                                                                                MailMessage.To() = ReceivedToEmailAddress
+                                                                                                                                MailMessage.To = ReceivedToEmailAddress
                                                                                                                             End If
 
                                                                                                                             'Specify the from email address
                                                                                                                             If (ReceivedFromDisplayName <> "") Then
                                                                                                                                 ' This uses the same "Name <address>" form as the To
                                                                                                                                 ' address above.
-                                                                                                                                MailMessage.From() = ReceivedFromDisplayName & "" & " <" & ReceivedFromEmailAddress & ">"
+                                                                                                                                MailMessage.From = ReceivedFromDisplayName & " <" & ReceivedFromEmailAddress & ">"
                                                                                                                             Else
-                                                                                                                                MailMessage.From() = ReceivedFromEmailAddress
+                                                                                                                                MailMessage.From = ReceivedFromEmailAddress
                                                                                                                             End If
 
                                                                                                                             'Specify the reply to email address
@@ -165,7 +163,7 @@ Partial Module CommandLineSMTP
                                                                                                                                 ' an address was given. It uses the same "Name
                                                                                                                                 ' <address>" form when a display name is present.
                                                                                                                                 If (ReceivedReplyToDisplayName <> "") Then
-                                                                                                                                    MailMessage.Headers.Add("Reply-To", ReceivedReplyToDisplayName & "" & " <" & ReceivedReplyToEmailAddress & ">")
+                                                                                                                                    MailMessage.Headers.Add("Reply-To", ReceivedReplyToDisplayName & " <" & ReceivedReplyToEmailAddress & ">")
                                                                                                                                 Else
                                                                                                                                     MailMessage.Headers.Add("Reply-To", ReceivedReplyToEmailAddress)
                                                                                                                                 End If
@@ -238,7 +236,7 @@ Partial Module CommandLineSMTP
                                                                                                                                                                 ' can continue. The flag it sets still stops the
                                                                                                                                                                 ' message from being sent.
                                                                                                                                                                 MailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList.Item(Counter1Integer)))
-                                                                                                                                                            Catch Exception As Exception
+                                                                                                                                                            Catch ExceptionObject As Exception
                                                                                                                                                                 AttachmentNotAddedBoolean = True
                                                                                                                                                             End Try
                                                                                                                                                         Else
@@ -293,9 +291,9 @@ Partial Module CommandLineSMTP
                                                                                                                                     'Return a success message
                                                                                                                                     EmailSentBoolean = True
 
-                                                                                                                                Catch Exception As Exception
+                                                                                                                                Catch ExceptionObject As Exception
                                                                                                                                     'Provide a response string if required
-                                                                                                                                    If (Exception.Message.ToString <> Nothing) Then
+                                                                                                                                    If (ExceptionObject.Message.ToString <> Nothing) Then
                                                                                                                                         ' This repeats the test above, because Nothing and
                                                                                                                                         ' "" compare equal for a String. A blank exception
                                                                                                                                         ' message produces the "no SMTP response" text. A
@@ -303,9 +301,9 @@ Partial Module CommandLineSMTP
                                                                                                                                         ' to send email." CRLF CRLF "The SMTP response
                                                                                                                                         ' was..." CRLF CRLF followed by the message text and
                                                                                                                                         ' a final CRLF.
-                                                                                                                                        If (Exception.Message.ToString <> "") Then
+                                                                                                                                        If (ExceptionObject.Message.ToString <> "") Then
                                                                                                                                             'Provide a string to hold the response
-                                                                                                                                            GlobalServerResponseString = "Unable to send email." & vbCrLf & vbCrLf & "The SMTP response was..." & vbCrLf & vbCrLf & Exception.Message.ToString & vbCrLf
+                                                                                                                                            GlobalServerResponseString = "Unable to send email." & vbCrLf & vbCrLf & "The SMTP response was..." & vbCrLf & vbCrLf & ExceptionObject.Message.ToString & vbCrLf
                                                                                                                                         Else
                                                                                                                                             'Provide a string to hold the response
                                                                                                                                             GlobalServerResponseString = "Unable to send email." & vbCrLf & vbCrLf & "There was no SMTP response." & vbCrLf
@@ -323,7 +321,7 @@ Partial Module CommandLineSMTP
                                                                                                                                 ' and GlobalServerResponseString is left unchanged.
                                                                                                                                 EmailSentBoolean = False
                                                                                                                             End If
-                                                                                                                        Catch Exception As Exception
+                                                                                                                        Catch ExceptionObject As Exception
                                                                                                                             ' Exceptions raised while building the message or
                                                                                                                             ' adding fields end here, and the result is False.
                                                                                                                             EmailSentBoolean = False

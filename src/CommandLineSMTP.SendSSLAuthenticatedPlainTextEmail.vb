@@ -92,9 +92,9 @@ Partial Module CommandLineSMTP
                                                                                                                     ' Each entry must pass three checks in order: the
                                                                                                                     ' path must be valid, the file name at the end of
                                                                                                                     ' the path must be valid, and the file must exist.
-                                                                                                                    If GlobalLibraryDLL.IsFilePathValid(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String)) = True Then
-                                                                                                                        If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String))) = True Then
-                                                                                                                            If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String)) = True Then
+                                                                                                                    If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(CounterInteger)) = True Then
+                                                                                                                        If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(CounterInteger))) = True Then
+                                                                                                                            If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(CounterInteger)) = True Then
 
                                                                                                                             Else
                                                                                                                                 InvalidAttachmentsFound = True
@@ -248,16 +248,16 @@ Partial Module CommandLineSMTP
 
                                                                                                                                         If ReceivedAttachmentsArrayList.Item(CounterInteger) <> Nothing Then
                                                                                                                                             If ReceivedAttachmentsArrayList.Item(CounterInteger) <> "" Then
-                                                                                                                                                If GlobalLibraryDLL.IsFilePathValid(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String)) = True Then
-                                                                                                                                                    If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String))) = True Then
-                                                                                                                                                        If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String)) = True Then
+                                                                                                                                                If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(CounterInteger)) = True Then
+                                                                                                                                                    If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(CounterInteger))) = True Then
+                                                                                                                                                        If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(CounterInteger)) = True Then
 
                                                                                                                                                             'Add attachment...
                                                                                                                                                             Try
                                                                                                                                                                 ' Any exception from MailAttachment or
                                                                                                                                                                 ' Attachments.Add marks a problem, and the loop goes
                                                                                                                                                                 ' on with the remaining entries instead of aborting.
-                                                                                                                                                                MailMessage.Attachments.Add(New MailAttachment(CType(ReceivedAttachmentsArrayList.Item(CounterInteger), String)))
+                                                                                                                                                                MailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList.Item(CounterInteger)))
                                                                                                                                                             Catch ErrorException As Exception
                                                                                                                                                                 ProblemFound = True
                                                                                                                                                             End Try

@@ -102,24 +102,24 @@ Partial Module CommandLineSMTP
                                                                                     CheckingAttachmentsSucceeded = False
                                                                                     If ReceivedAttachmentsArrayList IsNot Nothing Then
                                                                                         If ReceivedAttachmentsArrayList.Count > 0 Then
-                                                                                            Dim ArrayLevel As Integer
-                                                                                            ArrayLevel = 0
+                                                                                            Dim AttachmentCounter As Integer
+                                                                                            AttachmentCounter = 0
                                                                                             Dim FoundAttachmentsFailure As Boolean
                                                                                             FoundAttachmentsFailure = False
                                                                                             ' Every entry is checked even after one fails, and
                                                                                             ' the flag only records that at least one failure
                                                                                             ' happened.
-                                                                                            For ArrayLevel = 0 To ReceivedAttachmentsArrayList.Count - 1
-                                                                                                If ReceivedAttachmentsArrayList(ArrayLevel) <> Nothing Then
-                                                                                                    If ReceivedAttachmentsArrayList(ArrayLevel) <> "" Then
+                                                                                            For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
+                                                                                                If ReceivedAttachmentsArrayList(AttachmentCounter) <> Nothing Then
+                                                                                                    If ReceivedAttachmentsArrayList(AttachmentCounter) <> "" Then
                                                                                                         ' Each entry must pass these tests in order: path
                                                                                                         ' syntax, then the final filename, then existence on
                                                                                                         ' disk. A single failing entry stops the whole send.
-                                                                                                        If IsFilePathValid(ReceivedAttachmentsArrayList(ArrayLevel)) = True Then
+                                                                                                        If IsFilePathValid(ReceivedAttachmentsArrayList(AttachmentCounter)) = True Then
                                                                                                             ' Check that the filename of the attachment is valid
-                                                                                                            If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(ArrayLevel))) = True Then
+                                                                                                            If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(AttachmentCounter))) = True Then
                                                                                                                 ' Check that the file exists at the specified path
-                                                                                                                If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList(ArrayLevel)) = False Then
+                                                                                                                If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList(AttachmentCounter)) = False Then
                                                                                                                     FoundAttachmentsFailure = True
                                                                                                                 End If
                                                                                                             Else
@@ -245,28 +245,27 @@ Partial Module CommandLineSMTP
                                                                                                                 AttachmentsAddedSuccessfully = False
                                                                                                                 If ReceivedAttachmentsArrayList IsNot Nothing Then
                                                                                                                     If ReceivedAttachmentsArrayList.Count > 0 Then
-                                                                                                                        Dim ArrayLevel As Integer
-                                                                                                                        ArrayLevel = 0
+                                                                                                                        Dim AttachmentCounter As Integer
+                                                                                                                        AttachmentCounter = 0
                                                                                                                         Dim FoundAttachmentsFailure As Boolean
                                                                                                                         FoundAttachmentsFailure = False
                                                                                                                         ' Entries are checked in the same order as in the
                                                                                                                         ' first pass and are attached in list order.
-                                                                                                                        For ArrayLevel = 0 To ReceivedAttachmentsArrayList.Count - 1
-                                                                                                                            If ReceivedAttachmentsArrayList(ArrayLevel) <> Nothing Then
-                                                                                                                                If ReceivedAttachmentsArrayList(ArrayLevel) <> "" Then
-                                                                                                                                    If IsFilePathValid(ReceivedAttachmentsArrayList(ArrayLevel)) = True Then
+                                                                                                                        For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
+                                                                                                                            If ReceivedAttachmentsArrayList(AttachmentCounter) <> Nothing Then
+                                                                                                                                If ReceivedAttachmentsArrayList(AttachmentCounter) <> "" Then
+                                                                                                                                    If IsFilePathValid(ReceivedAttachmentsArrayList(AttachmentCounter)) = True Then
                                                                                                                                         ' Check that the filename of the attachment is valid
-                                                                                                                                        If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(ArrayLevel))) = True Then
+                                                                                                                                        If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(AttachmentCounter))) = True Then
                                                                                                                                             ' Check that the file exists at the specified path
-                                                                                                                                            If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList(ArrayLevel)) = True Then
+                                                                                                                                            If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList(AttachmentCounter)) = True Then
                                                                                                                                                 ' A failure to open or attach one file is caught for
                                                                                                                                                 ' that entry only, so the loop still checks the
                                                                                                                                                 ' rest. If any entry fails, no message is sent and
                                                                                                                                                 ' GlobalServerResponseString is not set.
                                                                                                                                                 Try
                                                                                                                                                     ' Attach the correct file to the email message
-                                                                                                                                                    Dim AttachFile As System.Web.Mail.MailAttachment = New System.Web.Mail.MailAttachment(CStr(ReceivedAttachmentsArrayList(ArrayLevel)))
-                                                                                                                                                    NewMailMessage.Attachments.Add(AttachFile)
+                                                                                                                                                    NewMailMessage.Attachments.Add(New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList(AttachmentCounter)))
                                                                                                                                                 Catch ex As Exception
                                                                                                                                                     FoundAttachmentsFailure = True
                                                                                                                                                 End Try

@@ -6,8 +6,6 @@ Imports System.DirectoryServices
 
 Partial Module CommandLineSMTP
 
-    ' Declare global variables.
-
     ''' <summary>
     ''' Returns True only when SmtpMail.Send finishes without an exception. Every other outcome
     ''' returns False: a validation failure, an attachment failure, an error while building the
@@ -24,12 +22,9 @@ Partial Module CommandLineSMTP
 
         ' Declare local variables.
         Dim CurrentIndex As Integer
-        Dim ToEmailWithDisplayName As String
-        Dim ReplyToEmailWithDisplayName As String
-        Dim FromEmailWithDisplayName As String
         Dim MailObject As MailMessage
         ' AttachmentsAreValid holds the result of the first pass over the attachments and decides
-        ' whether the message is built at all. The second pass sets AttachmentExists, which
+        ' whether the message is built at all. The second pass sets AttachmentsAreAdded, which
         ' decides whether it is sent.
         Dim AttachmentsAreValid As Boolean
         Dim InvalidAttachmentFound As Boolean
@@ -92,7 +87,7 @@ Partial Module CommandLineSMTP
                                                                                                 Dim ExistingAttachmentsArrayListCounter As Integer
 
                                                                                                 ' Declare local variables for the section that checks whether all attachments actually exist.
-                                                                                                Dim AttachmentExists As Boolean
+                                                                                                Dim AttachmentsAreAdded As Boolean
 
                                                                                                 ' Perform tests to make sure all the attachments are valid.
                                                                                                 AttachmentsAreValid = False
@@ -164,8 +159,7 @@ Partial Module CommandLineSMTP
 
                                                                                                         ' If the email should be sent to a destination with a name associated with it then form the email With"DISPLAY_NAME <EMAIL>", else just add the email address...
                                                                                                         If (ReceivedToDisplayName <> "") Then
-                                                                                                            ToEmailWithDisplayName = ReceivedToDisplayName & " <" & ReceivedToEmailAddress & ">"
-                                                                                                            MailObject.To = ToEmailWithDisplayName
+                                                                                                            MailObject.To = ReceivedToDisplayName & " <" & ReceivedToEmailAddress & ">"
                                                                                                         Else
                                                                                                             ' An empty display name sends to the bare address.
                                                                                                             MailObject.To = ReceivedToEmailAddress
@@ -173,8 +167,7 @@ Partial Module CommandLineSMTP
 
                                                                                                         ' If the email comes from a source with a name associated with it then form the email With"DISPLAY_NAME <EMAIL>", else just add the email address...
                                                                                                         If (ReceivedFromDisplayName <> "") Then
-                                                                                                            FromEmailWithDisplayName = ReceivedFromDisplayName & " <" & ReceivedFromEmailAddress & ">"
-                                                                                                            MailObject.From = FromEmailWithDisplayName
+                                                                                                            MailObject.From = ReceivedFromDisplayName & " <" & ReceivedFromEmailAddress & ">"
                                                                                                         Else
                                                                                                             MailObject.From = ReceivedFromEmailAddress
                                                                                                         End If
@@ -185,8 +178,7 @@ Partial Module CommandLineSMTP
                                                                                                             ' with a non-empty reply-to address. A display name
                                                                                                             ' given with an empty address is dropped.
                                                                                                             If (ReceivedReplyToDisplayName <> "") Then
-                                                                                                                ReplyToEmailWithDisplayName = ReceivedReplyToDisplayName & " <" & ReceivedReplyToEmailAddress & ">"
-                                                                                                                MailObject.Headers.Add("Reply-To", ReplyToEmailWithDisplayName)
+                                                                                                                MailObject.Headers.Add("Reply-To", ReceivedReplyToDisplayName & " <" & ReceivedReplyToEmailAddress & ">")
                                                                                                             Else
                                                                                                                 MailObject.Headers.Add("Reply-To", ReceivedReplyToEmailAddress)
                                                                                                             End If
@@ -220,7 +212,7 @@ Partial Module CommandLineSMTP
                                                                                                         MailObject.Body = vbCrLf & vbCrLf & ReceivedMessageBodyString & vbCrLf & vbCrLf
 
                                                                                                         ' Check whether attachments have been specified.
-                                                                                                        AttachmentExists = False
+                                                                                                        AttachmentsAreAdded = False
                                                                                                         If (ReceivedAttachmentsArrayList IsNot Nothing) Then
                                                                                                             If (ReceivedAttachmentsArrayList.Count > 0) Then
 
@@ -270,19 +262,19 @@ Partial Module CommandLineSMTP
                                                                                                                     ' A bad entry here means the message is not sent,
                                                                                                                     ' even though some valid attachments were already
                                                                                                                     ' added to it.
-                                                                                                                    AttachmentExists = False
+                                                                                                                    AttachmentsAreAdded = False
                                                                                                                 Else
-                                                                                                                    AttachmentExists = True
+                                                                                                                    AttachmentsAreAdded = True
                                                                                                                 End If
                                                                                                             Else
-                                                                                                                AttachmentExists = False
+                                                                                                                AttachmentsAreAdded = False
                                                                                                             End If
                                                                                                         Else
-                                                                                                            AttachmentExists = True
+                                                                                                            AttachmentsAreAdded = True
                                                                                                         End If
 
                                                                                                         ' Only send the email if all specified attachments were added.
-                                                                                                        If (AttachmentExists = True) Then
+                                                                                                        If (AttachmentsAreAdded = True) Then
                                                                                                             Try
                                                                                                                 ' The port is applied only for 26, 443, 465, 587 and
                                                                                                                 ' 2525. Any other value adds no field and leaves the

@@ -288,11 +288,11 @@ Partial Module CommandLineSMTP
                                                                                                     If ReceivedAttachmentsArrayList.Count > 0 Then
 
                                                                                                         Dim CounterInteger As Integer = 0
-                                                                                                        ' Despite its name, this flag is set True when any
+                                                                                                        ' This flag is set True when any
                                                                                                         ' entry fails a check, and True blocks the send.
                                                                                                         ' Every entry is checked because the loop does not
                                                                                                         ' stop at the first failure.
-                                                                                                        Dim BooleanAttachmentsOK As Boolean = False
+                                                                                                        Dim BooleanAttachmentsFailed As Boolean = False
 
                                                                                                         For CounterInteger = 0 To ReceivedAttachmentsArrayList.Count - 1
                                                                                                             If ReceivedAttachmentsArrayList.Item(CounterInteger) <> Nothing Then
@@ -305,25 +305,25 @@ Partial Module CommandLineSMTP
                                                                                                                             If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(CounterInteger)) = True Then
 
                                                                                                                             Else
-                                                                                                                                BooleanAttachmentsOK = True
+                                                                                                                                BooleanAttachmentsFailed = True
                                                                                                                             End If
                                                                                                                         Else
-                                                                                                                            BooleanAttachmentsOK = True
+                                                                                                                            BooleanAttachmentsFailed = True
                                                                                                                         End If
                                                                                                                     Else
-                                                                                                                        BooleanAttachmentsOK = True
+                                                                                                                        BooleanAttachmentsFailed = True
                                                                                                                     End If
                                                                                                                 Else
-                                                                                                                    BooleanAttachmentsOK = True
+                                                                                                                    BooleanAttachmentsFailed = True
                                                                                                                 End If
                                                                                                             Else
-                                                                                                                BooleanAttachmentsOK = True
+                                                                                                                BooleanAttachmentsFailed = True
                                                                                                             End If
                                                                                                         Next
 
                                                                                                         ' One failed entry blocks the whole email. No entry
                                                                                                         ' is skipped so that the rest can still be sent.
-                                                                                                        If BooleanAttachmentsOK = True Then
+                                                                                                        If BooleanAttachmentsFailed = True Then
                                                                                                             BooleanUseConstructedMailMessage = False
                                                                                                         Else
                                                                                                             BooleanUseConstructedMailMessage = True
@@ -410,10 +410,10 @@ Partial Module CommandLineSMTP
                                                                                                             If ReceivedAttachmentsArrayList.Count > 0 Then
 
                                                                                                                 Dim CounterInteger As Integer = 0
-                                                                                                                ' This has the same inverted meaning as in the first
+                                                                                                                ' This has the same meaning as in the first
                                                                                                                 ' pass: True means at least one attachment could not
                                                                                                                 ' be added.
-                                                                                                                Dim BooleanAttachmentsOK As Boolean = False
+                                                                                                                Dim BooleanAttachmentsFailed As Boolean = False
 
                                                                                                                 ' The checks are repeated because the files are only
                                                                                                                 ' opened here. A file removed since the first pass,
@@ -429,26 +429,26 @@ Partial Module CommandLineSMTP
                                                                                                                                         Try
                                                                                                                                             ObjectMailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList.Item(CounterInteger)))
                                                                                                                                         Catch ObjectException As Exception
-                                                                                                                                            BooleanAttachmentsOK = True
+                                                                                                                                            BooleanAttachmentsFailed = True
                                                                                                                                         End Try
                                                                                                                                     Else
-                                                                                                                                        BooleanAttachmentsOK = True
+                                                                                                                                        BooleanAttachmentsFailed = True
                                                                                                                                     End If
                                                                                                                                 Else
-                                                                                                                                    BooleanAttachmentsOK = True
+                                                                                                                                    BooleanAttachmentsFailed = True
                                                                                                                                 End If
                                                                                                                             Else
-                                                                                                                                BooleanAttachmentsOK = True
+                                                                                                                                BooleanAttachmentsFailed = True
                                                                                                                             End If
                                                                                                                         Else
-                                                                                                                            BooleanAttachmentsOK = True
+                                                                                                                            BooleanAttachmentsFailed = True
                                                                                                                         End If
                                                                                                                     Else
-                                                                                                                        BooleanAttachmentsOK = True
+                                                                                                                        BooleanAttachmentsFailed = True
                                                                                                                     End If
                                                                                                                 Next
 
-                                                                                                                If BooleanAttachmentsOK = True Then
+                                                                                                                If BooleanAttachmentsFailed = True Then
                                                                                                                     BooleanSendConstructedMailMessage = False
                                                                                                                 Else
                                                                                                                     BooleanSendConstructedMailMessage = True
