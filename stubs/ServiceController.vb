@@ -1,7 +1,8 @@
 ' Stand-in for the Windows Service Control Manager, which Mono does not have on Linux (its
 ' System.ServiceProcess.ServiceController throws NotImplementedException there). The namespace
-' ServiceProcess at the project's root is what GlobalLibraryDLL.WindowsServicesAndSCORM12Manifest.vb's ServiceProcess.ServiceController
-' binds to; src/App.vbproj compiles this file only where the OS is not Windows.
+' ServiceProcess at the project's root is what ServiceProcess.ServiceController in
+' GlobalLibraryDLL.WindowsServicesAndSCORM12Manifest.vb binds to; src/App.vbproj compiles this file
+' only where the OS is not Windows.
 '
 ' Each service is a file in one folder, ~/.local/share/ServiceControlManager, named after the service
 ' and holding its status name ("Stopped", "Running", ...). Writing such a file sets up a service; the
