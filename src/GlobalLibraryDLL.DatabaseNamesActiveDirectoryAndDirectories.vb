@@ -31,20 +31,20 @@ Partial Public Class GlobalLibraryDLL
                     ReceivedDatabaseName = ReceivedDatabaseName.ToLower
                     ' Do NOT use any other characters other than the ones below.
                     ' This is to prevent the risk of SQL injection.
-                    Dim Arr_StringToValidate() As String = {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", " ", "-", "_"}
+                    Dim ArrayAllowedCharacters() As String = {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", " ", "-", "_"}
                     Dim Count1 As Integer = 0
                     Dim Count2 As Integer = 0
-                    Dim IValid As Integer = 0
+                    Dim FoundMatch As Integer = 0
                     ' The loop never stops early. One character outside the list makes the answer
                     ' False, and nothing sets it back to True.
                     For Count2 = 0 To ReceivedDatabaseName.Length - 1
-                        IValid = 0
-                        For Count1 = 0 To Arr_StringToValidate.Length - 1
-                            If ReceivedDatabaseName.Substring(Count2, 1) = Arr_StringToValidate(Count1) Then
-                                IValid = -1
+                        FoundMatch = 0
+                        For Count1 = 0 To ArrayAllowedCharacters.Length - 1
+                            If ReceivedDatabaseName.Substring(Count2, 1) = ArrayAllowedCharacters(Count1) Then
+                                FoundMatch = -1
                             End If
                         Next
-                        If IValid = 0 Then
+                        If FoundMatch = 0 Then
                             BooleanAnswer = False
                         End If
                     Next
@@ -141,18 +141,18 @@ Partial Public Class GlobalLibraryDLL
                     If IsCharacterAnAlphaCharacter(ReceivedSQLServerInstanceName.Substring(0, 1)) = True Or ReceivedSQLServerInstanceName.Substring(0, 1) = "_" Then
                         ' Do NOT use any other characters other than the ones below.
                         ' This is to prevent the risk of SQL injection.
-                        Dim Arr_StringToValidate() As String = {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", "$", "_"}
+                        Dim ArrayAllowedCharacters() As String = {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", "$", "_"}
                         Dim Count1 As Integer = 0
                         Dim Count2 As Integer = 0
-                        Dim IValid As Integer = 0
+                        Dim FoundMatch As Integer = 0
                         For Count2 = 0 To ReceivedSQLServerInstanceName.Length - 1
-                            IValid = 0
-                            For Count1 = 0 To Arr_StringToValidate.Length - 1
-                                If ReceivedSQLServerInstanceName.Substring(Count2, 1) = Arr_StringToValidate(Count1) Then
-                                    IValid = -1
+                            FoundMatch = 0
+                            For Count1 = 0 To ArrayAllowedCharacters.Length - 1
+                                If ReceivedSQLServerInstanceName.Substring(Count2, 1) = ArrayAllowedCharacters(Count1) Then
+                                    FoundMatch = -1
                                 End If
                             Next
-                            If IValid = 0 Then
+                            If FoundMatch = 0 Then
                                 BooleanAnswer = False
                             End If
                         Next

@@ -398,8 +398,7 @@ Partial Public Class GlobalLibraryDLL
         '
         ' Start of code for function
         '
-        Dim FoundBoolean As Boolean = False
-        Dim MessageSentBoolean As Boolean
+        Dim MessageSentBoolean As Boolean = False
         '
         ' Check primary information like to address and from address
         '
@@ -456,7 +455,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                 ' passed, or the list is non-empty and every item
                                                                                                 ' passed all checks. Only True lets sending go
                                                                                                 ' ahead.
-                                                                                                Dim FoundErrorsBoolean As Boolean = False
+                                                                                                Dim AttachmentsAcceptedBoolean As Boolean = False
                                                                                                 '
                                                                                                 ' If attachments were supplied, check that they are added using correct format. If
                                                                                                 ' attachments are nothing, then skip this step.
@@ -513,20 +512,20 @@ Partial Public Class GlobalLibraryDLL
                                                                                                             End If
                                                                                                         Next
                                                                                                         If AttachmentDataError = True Then
-                                                                                                            FoundErrorsBoolean = False
+                                                                                                            AttachmentsAcceptedBoolean = False
                                                                                                         Else
-                                                                                                            FoundErrorsBoolean = True
+                                                                                                            AttachmentsAcceptedBoolean = True
                                                                                                         End If
                                                                                                     Else
                                                                                                         ' Initial attachment list did not have any values
-                                                                                                        FoundErrorsBoolean = False
+                                                                                                        AttachmentsAcceptedBoolean = False
                                                                                                     End If
                                                                                                 Else
                                                                                                     ' Attachments were not supplied, so no issues
-                                                                                                    FoundErrorsBoolean = True
+                                                                                                    AttachmentsAcceptedBoolean = True
                                                                                                 End If
 
-                                                                                                If FoundErrorsBoolean = True Then
+                                                                                                If AttachmentsAcceptedBoolean = True Then
                                                                                                     '
                                                                                                     ' Check that auth username value is not empty and does not have spaces, tabs, or returns
                                                                                                     '
@@ -710,104 +709,104 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                         ' accepted the message, not that it was delivered.
                                                                                                                                         System.Web.Mail.SmtpMail.Send(CurrentMail)
                                                                                                                                     End SyncLock
-                                                                                                                                    FoundBoolean = True
+                                                                                                                                    MessageSentBoolean = True
                                                                                                                                 Catch ex As Exception
-                                                                                                                                    FoundBoolean = False
+                                                                                                                                    MessageSentBoolean = False
                                                                                                                                 End Try
                                                                                                                             Else
-                                                                                                                                FoundBoolean = False
+                                                                                                                                MessageSentBoolean = False
                                                                                                                             End If
                                                                                                                         Catch ex As Exception
-                                                                                                                            FoundBoolean = False
+                                                                                                                            MessageSentBoolean = False
                                                                                                                         End Try
                                                                                                                     Else
-                                                                                                                        FoundBoolean = False
+                                                                                                                        MessageSentBoolean = False
                                                                                                                     End If
                                                                                                                 Else
-                                                                                                                    FoundBoolean = False
+                                                                                                                    MessageSentBoolean = False
                                                                                                                 End If
                                                                                                             Else
-                                                                                                                FoundBoolean = False
+                                                                                                                MessageSentBoolean = False
                                                                                                             End If
                                                                                                         Else
-                                                                                                            FoundBoolean = False
+                                                                                                            MessageSentBoolean = False
                                                                                                         End If
                                                                                                     Else
-                                                                                                        FoundBoolean = False
+                                                                                                        MessageSentBoolean = False
                                                                                                     End If
                                                                                                 Else
-                                                                                                    FoundBoolean = False
+                                                                                                    MessageSentBoolean = False
                                                                                                 End If
                                                                                             Else
-                                                                                                FoundBoolean = False
+                                                                                                MessageSentBoolean = False
                                                                                             End If
                                                                                         Else
-                                                                                            FoundBoolean = False
+                                                                                            MessageSentBoolean = False
                                                                                         End If
                                                                                     Else
-                                                                                        FoundBoolean = False
+                                                                                        MessageSentBoolean = False
                                                                                     End If
                                                                                 Else
-                                                                                    FoundBoolean = False
+                                                                                    MessageSentBoolean = False
                                                                                 End If
                                                                             Else
-                                                                                FoundBoolean = False
+                                                                                MessageSentBoolean = False
                                                                             End If
                                                                         Else
-                                                                            FoundBoolean = False
+                                                                            MessageSentBoolean = False
                                                                         End If
                                                                     Else
-                                                                        FoundBoolean = False
+                                                                        MessageSentBoolean = False
                                                                     End If
                                                                 Else
-                                                                    FoundBoolean = False
+                                                                    MessageSentBoolean = False
                                                                 End If
                                                             Else
-                                                                FoundBoolean = False
+                                                                MessageSentBoolean = False
                                                             End If
                                                         Else
-                                                            FoundBoolean = False
+                                                            MessageSentBoolean = False
                                                         End If
                                                     Else
-                                                        FoundBoolean = False
+                                                        MessageSentBoolean = False
                                                     End If
                                                 Else
-                                                    FoundBoolean = False
+                                                    MessageSentBoolean = False
                                                 End If
                                             Else
-                                                FoundBoolean = False
+                                                MessageSentBoolean = False
                                             End If
                                         Else
-                                            FoundBoolean = False
+                                            MessageSentBoolean = False
                                         End If
                                     Else
-                                        FoundBoolean = False
+                                        MessageSentBoolean = False
                                     End If
                                 Else
-                                    FoundBoolean = False
+                                    MessageSentBoolean = False
                                 End If
                             Else
-                                FoundBoolean = False
+                                MessageSentBoolean = False
                             End If
                         Else
-                            FoundBoolean = False
+                            MessageSentBoolean = False
                         End If
                     Else
-                        FoundBoolean = False
+                        MessageSentBoolean = False
                     End If
                 Else
-                    FoundBoolean = False
+                    MessageSentBoolean = False
                 End If
             Else
-                FoundBoolean = False
+                MessageSentBoolean = False
             End If
         Else
-            FoundBoolean = False
+            MessageSentBoolean = False
         End If
         '
         ' Return data
         '
-        Return FoundBoolean
+        Return MessageSentBoolean
         '
     End Function
 

@@ -66,8 +66,7 @@ Partial Public Class GlobalLibraryDLL
                                                                         ' request is sent with no credentials and the call
                                                                         ' still goes ahead rather than returning False.
                                                                         WebRequest.PreAuthenticate = True
-                                                                        Dim NetworkCredential As New Net.NetworkCredential(ReceivedUsername, ReceivedPassword)
-                                                                        WebRequest.Credentials = NetworkCredential
+                                                                        WebRequest.Credentials = New Net.NetworkCredential(ReceivedUsername, ReceivedPassword)
                                                                     End If
                                                                 End If
                                                             End If

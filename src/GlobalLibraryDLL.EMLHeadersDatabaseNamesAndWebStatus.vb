@@ -28,7 +28,6 @@ Partial Public Class GlobalLibraryDLL
         ' below removes.
         Dim TempStringArray() As String = ReceivedEMLFileString.Split(vbNewLine)
         Dim CounterVariable As Integer = 0
-        Dim TempString As String = Nothing
 
         If TempStringArray.Length > 0 Then
 
@@ -112,7 +111,6 @@ Partial Public Class GlobalLibraryDLL
         ' feeds.
         Dim TempStringArray() As String = ReceivedEMLFileString.Split(vbNewLine)
         Dim CounterVariable As Integer = 0
-        Dim TempString As String = Nothing
 
         If TempStringArray.Length > 0 Then
 
@@ -185,7 +183,6 @@ Partial Public Class GlobalLibraryDLL
 
         Dim TempStringArray() As String = ReceivedEMLFileString.Split(vbNewLine)
         Dim CounterVariable As Integer = 0
-        Dim TempString As String = Nothing
 
         If TempStringArray.Length > 0 Then
 
@@ -298,7 +295,6 @@ Partial Public Class GlobalLibraryDLL
 
         Dim TempStringArray() As String = ReceivedEMLFileString.Split(vbNewLine)
         Dim CounterVariable As Integer = 0
-        Dim TempString As String = Nothing
 
         If TempStringArray.Length > 0 Then
 
@@ -443,7 +439,6 @@ Partial Public Class GlobalLibraryDLL
 
         Dim TempStringArray() As String = ReceivedEMLFileString.Split(vbNewLine)
         Dim CounterVariable As Integer = 0
-        Dim TempString As String = Nothing
 
         If TempStringArray.Length > 0 Then
 
@@ -722,7 +717,6 @@ Partial Public Class GlobalLibraryDLL
     Public Shared Function IsDatabaseTableNameValid(ByVal ReceivedTableName As String) As Boolean
         ' Starts True and is only ever lowered, so any failed check decides the result.
         Dim ReturnFlag As Boolean = True
-        Dim CounterVariable As Integer = 0
 
         If ReceivedTableName = Nothing Then
             ReturnFlag = False
@@ -744,7 +738,7 @@ Partial Public Class GlobalLibraryDLL
         ' below and fails.
         ReceivedTableName = ReceivedTableName.ToLower()
 
-        Dim ValidEMailAddressCharacters() As String = New String() {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", _
+        Dim ValidTableNameCharacters() As String = New String() {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", _
                                                   " ", "-", "_"}
 
 
@@ -754,8 +748,8 @@ Partial Public Class GlobalLibraryDLL
 
         For ReceivedTableNameCharacterCounter = 0 To (ReceivedTableName.Length - 1)
             ReceivedTableNameIsThereAZeroCounter = 0
-            For ReceivedTableNameCharacterArrayCounter = 0 To (ValidEMailAddressCharacters.Length - 1)
-                If ReceivedTableName.Substring(ReceivedTableNameCharacterCounter, 1) = ValidEMailAddressCharacters(ReceivedTableNameCharacterArrayCounter) Then
+            For ReceivedTableNameCharacterArrayCounter = 0 To (ValidTableNameCharacters.Length - 1)
+                If ReceivedTableName.Substring(ReceivedTableNameCharacterCounter, 1) = ValidTableNameCharacters(ReceivedTableNameCharacterArrayCounter) Then
                     ReceivedTableNameIsThereAZeroCounter = -1
                 End If
             Next
@@ -788,7 +782,6 @@ Partial Public Class GlobalLibraryDLL
         ' Same rules as IsDatabaseTableNameValid: up to 128 characters from a to z, digits, space,
         ' hyphen and underscore, with no leading or trailing space.
         Dim ReturnFlag As Boolean = True
-        Dim CounterVariable As Integer = 0
 
         If ReceivedColumnName = Nothing Then
             ReturnFlag = False
@@ -810,7 +803,7 @@ Partial Public Class GlobalLibraryDLL
 
         'Allowing spaces for getting access database col names.
 
-        Dim ValidEMailAddressCharacters() As String = New String() {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", _
+        Dim ValidColumnNameCharacters() As String = New String() {"a", "b", "c", "d", "e", "f", "g", "h", "i", "j", "k", "l", "m", "n", "o", "p", "q", "r", "s", "t", "u", "v", "w", "x", "y", "z", "1", "2", "3", "4", "5", "6", "7", "8", "9", "0", _
                                                   " ", "-", "_"}
 
 
@@ -820,8 +813,8 @@ Partial Public Class GlobalLibraryDLL
 
         For ReceivedColumnNameCharacterCounter = 0 To (ReceivedColumnName.Length - 1)
             ReceivedColumnNameIsThereAZeroCounter = 0
-            For ReceivedColumnNameCharacterArrayCounter = 0 To (ValidEMailAddressCharacters.Length - 1)
-                If ReceivedColumnName.Substring(ReceivedColumnNameCharacterCounter, 1) = ValidEMailAddressCharacters(ReceivedColumnNameCharacterArrayCounter) Then
+            For ReceivedColumnNameCharacterArrayCounter = 0 To (ValidColumnNameCharacters.Length - 1)
+                If ReceivedColumnName.Substring(ReceivedColumnNameCharacterCounter, 1) = ValidColumnNameCharacters(ReceivedColumnNameCharacterArrayCounter) Then
                     ReceivedColumnNameIsThereAZeroCounter = -1
                 End If
             Next

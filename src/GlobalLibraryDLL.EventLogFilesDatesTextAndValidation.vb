@@ -915,13 +915,13 @@ Partial Public Class GlobalLibraryDLL
                     'Make sure the file that we're looking for exists.
                     If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedTextFileFullServerFilePath) = True Then
                         'Create a fileinfo object to be able to use its exists property.
-                        Dim INIFileInfoObject As New FileInfo(ReceivedTextFileFullServerFilePath)
+                        Dim TextFileInfoObject As New FileInfo(ReceivedTextFileFullServerFilePath)
                         ' The reader starts as Nothing so the Catch and the block after the Try
                         ' can tell whether it was opened before closing it.
-                        Dim INIFileStreamReader As StreamReader = Nothing
+                        Dim TextFileStreamReader As StreamReader = Nothing
 
                         'Make sure that the text file exists
-                        If INIFileInfoObject.Exists = True Then
+                        If TextFileInfoObject.Exists = True Then
                             'TEXT FILE EXISTS. ATTEMPT TO READ IT.
                             Try
                                 '**************************************************************************************************
@@ -929,25 +929,25 @@ Partial Public Class GlobalLibraryDLL
 
                                 'Create a stream reader to read the text file.
                                 'Note the stream reading starts from the first available line (Point 0) and extends to the very last line of the text file.
-                                INIFileStreamReader = INIFileInfoObject.OpenText
+                                TextFileStreamReader = TextFileInfoObject.OpenText
 
                                 'Read the complete incoming text file into the return value.
-                                ReturnValue = INIFileStreamReader.ReadToEnd
+                                ReturnValue = TextFileStreamReader.ReadToEnd
                                 ' OpenText reads the file as UTF-8. ReadToEnd keeps the line
                                 ' endings as they are in the file, so CR LF pairs remain for
                                 ' GetKey_A_FromSection_B_FromINIFileString_C. Closing a
                                 ' StreamReader that is already closed does not throw, so the later
                                 ' Close calls are harmless.
-                                INIFileStreamReader.Close()
+                                TextFileStreamReader.Close()
 
                                 'INI FILE IS LOADED, CLOSE AND RELEASE IT.
                                 '**************************************************************************************************
                             Catch ex As Exception
                                 'Something went wrong while trying to load the text file. Close and release it.
-                                If INIFileStreamReader IsNot Nothing Then
+                                If TextFileStreamReader IsNot Nothing Then
                                     ' The reader may have been opened before the failure, so it is
                                     ' closed here.
-                                    INIFileStreamReader.Close()
+                                    TextFileStreamReader.Close()
                                 End If
                                 ' An empty file also returns an empty string, so callers cannot
                                 ' tell an empty file from a failed read.
@@ -955,9 +955,9 @@ Partial Public Class GlobalLibraryDLL
                             End Try
 
                             'CLOSE AND RELEASE THE STREAMREADER EVEN IF THERE WAS AN ERROR WHILE TRYING TO READ THE LINES FROM THE INI FILE.
-                            If INIFileStreamReader IsNot Nothing Then
+                            If TextFileStreamReader IsNot Nothing Then
                                 ' This runs after both the success path and the Catch path.
-                                INIFileStreamReader.Close()
+                                TextFileStreamReader.Close()
                             End If
                         Else
                             'INI FILE DOES NOT EXIST.
@@ -1087,9 +1087,8 @@ Partial Public Class GlobalLibraryDLL
 
 
 
-                                    Dim AllFileLinesAsString As String = ReceivedINIFileString
                                     'NOTE: The carriage return line feed must be broken apart on each line using (ASCII=013 + ASCII=010) CHR(13) + CHR(10) - The Windows operate based computers always store their carriage return differently than Unix and Linux computers.
-                                    Dim FileLinesAsArray() As String = AllFileLinesAsString.Split(Chr(13))
+                                    Dim FileLinesAsArray() As String = ReceivedINIFileString.Split(Chr(13))
 
 
 
@@ -1098,7 +1097,7 @@ Partial Public Class GlobalLibraryDLL
                                     ' These counters and the flag are each set before they are
                                     ' used below, so their declared starting values do not matter.
                                     Dim TotalValidSectionHeaderLinesCounter As Integer                  'Used for telling how many lines are the same as the section header that we are searching for.
-                                    Dim SectionHeaderAndKeyCntainerFirstFoundFlag As Boolean            'Used to control when a valid key and section has been found on a particular line within the INI File.
+                                    Dim SectionHeaderAndKeyContainerFirstFoundFlag As Boolean           'Used to control when a valid key and section has been found on a particular line within the INI File.
                                     Dim TotalValidKeysInSectionFound As Integer                         'Used to get a count of how many key/value pairs have been found within the valid section header. (In the event that a single valid section header would contain multiple lines with the same key name)
                                     'LOOP THROUGH THE CONTENTS OF THE INI FILE
 
@@ -1149,7 +1148,7 @@ Partial Public Class GlobalLibraryDLL
                                         'CHECK THAT THE PROPER NUMBER OF SECTIONS WERE FOUND INSIDE THE ORIGINAL INI FILE STRING.
                                         If TotalValidSectionHeaderLinesCounter = 1 Then
                                             'Section was found in the array. Reset the counter to zero to reflect the number of times that the key should appear in the given section.
-                                            SectionHeaderAndKeyCntainerFirstFoundFlag = False
+                                            SectionHeaderAndKeyContainerFirstFoundFlag = False
                                             ' From here a line is searched only while it sits
                                             ' after the target header and before the next line
                                             ' that starts with "["; lines before the header are
@@ -1176,17 +1175,17 @@ Partial Public Class GlobalLibraryDLL
                                                             'CHECK TO SEE IF THE SECTION HAS BEEN FOUND FOR BECAUSE THE ACTUAL KEY FOR THIS SECTION OCCURRS AFTER THE SECTION
                                                             If FileLinesAsArray(CurrentINIFileLinesCounter).ToLower = "[" + ReceivedTargetSection.ToLower + "]" Then
                                                                 'START THE SEARCH BECAUSE WHAT FOLLOWS BELOW THE CURRENT LINE AFTER THE SECTION HEADER ARE THE KEYS LOOKING FOR
-                                                                SectionHeaderAndKeyCntainerFirstFoundFlag = True
+                                                                SectionHeaderAndKeyContainerFirstFoundFlag = True
                                                             ElseIf (FileLinesAsArray(CurrentINIFileLinesCounter).Substring(0, 1) = "[") Then
                                                                 'STOP THE SEARCH BECAUSE ANOTHER SECTION HEADER HAS BEEN REACHED
-                                                                SectionHeaderAndKeyCntainerFirstFoundFlag = False
+                                                                SectionHeaderAndKeyContainerFirstFoundFlag = False
                                                             End If
 
                                                             '**************************************************************************************************
                                                             'CHECK TO SEE IF THE ACTUAL KEY THAT WE SHOULD BE LOOKING FOR IS CONTAINED IN THE SECTION
                                                             'If the line starts with the name of the key we are looking for followed by an equal sign then the value follows the equal sign.
                                                             'Start reading data just after the location where the equal sign is found.
-                                                            If (SectionHeaderAndKeyCntainerFirstFoundFlag = True) AndAlso (FileLinesAsArray(CurrentINIFileLinesCounter).Length >= (ReceivedTargetKey.Length + 1)) Then
+                                                            If (SectionHeaderAndKeyContainerFirstFoundFlag = True) AndAlso (FileLinesAsArray(CurrentINIFileLinesCounter).Length >= (ReceivedTargetKey.Length + 1)) Then
                                                                 'FIND OUT IF WE'VE FOUND ANY OF THE LINES THAT CONTAIN THE TARGET KEY
                                                                 If FileLinesAsArray(CurrentINIFileLinesCounter).Substring(0, (ReceivedTargetKey.Length + 1)).ToLower = ReceivedTargetKey.ToLower + "=" Then
                                                                     'WE'VE FOUND ANOTHER KEY THAT SEEMS TO MATCH THE TARGET KEY IN THE CURRENT TARGET SECTION

@@ -45,7 +45,7 @@ Partial Public Class GlobalLibraryDLL
                                             ' the path check and its last part passes the filename
                                             ' check. For example "content/index.html" is checked
                                             ' as "x:\content\index.html".
-                                            If IsFilenameValid(ReceivedLaunchPageRelativeFilePath) = True Or (ReceivedLaunchPageRelativeFilePath.IndexOf("\") = -1 And IsFilePathValid("x:\" & CStr(Replace(ReceivedLaunchPageRelativeFilePath, "/", "\"))) = True And IsFilenameValid(GetEndFilenameFromCompleteFilePath("x:\" & CStr(Replace(ReceivedLaunchPageRelativeFilePath, "/", "\")))) = True) Then
+                                            If IsFilenameValid(ReceivedLaunchPageRelativeFilePath) = True Or (ReceivedLaunchPageRelativeFilePath.IndexOf("\") = -1 And IsFilePathValid("x:\" & Replace(ReceivedLaunchPageRelativeFilePath, "/", "\")) = True And IsFilenameValid(GetEndFilenameFromCompleteFilePath("x:\" & Replace(ReceivedLaunchPageRelativeFilePath, "/", "\"))) = True) Then
                                                 IsReceivedLaunchPageRelativeFilePathValid = True
                                             Else
                                                 'At this point we know it's not a valid filename or file path so check whether it's a URL
@@ -408,7 +408,7 @@ Partial Public Class GlobalLibraryDLL
                             Dim CSVFileStringArrayWithDoubleQuotesProcessed As New ArrayList
                             ' CRLF is first made one CR, then records are split on CR. Text using
                             ' only LF comes back as a single record.
-                            CSVFileStringArray = Replace(CStr(ReceivedCSVFileString), vbCrLf, vbCr).Split(vbCr)
+                            CSVFileStringArray = Replace(ReceivedCSVFileString, vbCrLf, vbCr).Split(vbCr)
                             Dim CSVFileArrayCounter As Integer
                             Dim QuotesArrayCounter As Integer
                             If CSVFileStringArray.Length > 0 Then
@@ -487,7 +487,7 @@ Partial Public Class GlobalLibraryDLL
             If ReceivedCSVFileString <> "" Then
                 Dim CSVFileStringArray() As String
                 Dim CSVFileStringArrayWithDoubleQuotesProcessed As New ArrayList
-                CSVFileStringArray = Replace(CStr(ReceivedCSVFileString), vbCrLf, vbCr).Split(vbCr)
+                CSVFileStringArray = Replace(ReceivedCSVFileString, vbCrLf, vbCr).Split(vbCr)
                 Dim CSVFileArrayCounter As Integer
                 Dim QuotesArrayCounter As Integer
                 Dim ReadyToCheckDoubleQuotesIfNumberIsEven As Boolean = True

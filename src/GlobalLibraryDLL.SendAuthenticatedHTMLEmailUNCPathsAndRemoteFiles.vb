@@ -54,9 +54,9 @@ Partial Public Class GlobalLibraryDLL
 
                                                                                     For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
                                                                                         If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> Nothing AndAlso ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> "" Then
-                                                                                            If GlobalLibraryDLL.IsFilePathValid(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String)) = True Then
-                                                                                                If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String))) = True Then
-                                                                                                    If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String)) = True Then
+                                                                                            If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
+                                                                                                If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter))) = True Then
+                                                                                                    If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
 
                                                                                                     Else
                                                                                                         AttachmentsProblem = True
@@ -159,7 +159,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                         SMTPMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", ReceivedUsername)
                                                                                                         SMTPMailMessage.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", ReceivedPassword)
 
-                                                                                                        Dim AttachmentsOK2 As Boolean = False
+                                                                                                        Dim AttachmentsAdded As Boolean = False
 
                                                                                                         If ReceivedAttachmentsArrayList Is Nothing = False Then
                                                                                                             If ReceivedAttachmentsArrayList.Count > 0 Then
@@ -168,11 +168,11 @@ Partial Public Class GlobalLibraryDLL
 
                                                                                                                 For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
                                                                                                                     If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> Nothing AndAlso ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> "" Then
-                                                                                                                        If GlobalLibraryDLL.IsFilePathValid(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String)) = True Then
-                                                                                                                            If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String))) = True Then
-                                                                                                                                If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String)) = True Then
+                                                                                                                        If GlobalLibraryDLL.IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
+                                                                                                                            If GlobalLibraryDLL.IsFilenameValid(GlobalLibraryDLL.GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter))) = True Then
+                                                                                                                                If GlobalLibraryDLL.DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) = True Then
                                                                                                                                     Try
-                                                                                                                                        SMTPMailMessage.Attachments.Add(New MailAttachment(CType(ReceivedAttachmentsArrayList.Item(AttachmentCounter), String)))
+                                                                                                                                        SMTPMailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList.Item(AttachmentCounter)))
                                                                                                                                     Catch ex As Exception
                                                                                                                                         AttachmentsProblem = True
                                                                                                                                     End Try
@@ -191,18 +191,18 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                 Next
 
                                                                                                                 If AttachmentsProblem = True Then
-                                                                                                                    AttachmentsOK2 = False
+                                                                                                                    AttachmentsAdded = False
                                                                                                                 Else
-                                                                                                                    AttachmentsOK2 = True
+                                                                                                                    AttachmentsAdded = True
                                                                                                                 End If
                                                                                                             Else
-                                                                                                                AttachmentsOK2 = False
+                                                                                                                AttachmentsAdded = False
                                                                                                             End If
                                                                                                         Else
-                                                                                                            AttachmentsOK2 = True
+                                                                                                            AttachmentsAdded = True
                                                                                                         End If
 
-                                                                                                        If AttachmentsOK2 = True Then
+                                                                                                        If AttachmentsAdded = True Then
                                                                                                             Try
                                                                                                                 ' SmtpServer is a shared property of SmtpMail, so
                                                                                                                 ' its value is process-wide. It is set immediately
@@ -583,7 +583,6 @@ Partial Public Class GlobalLibraryDLL
                     Dim ThisStreamReader As StreamReader
                     Dim ThisHttpStatusCode As Integer
                     Dim ThisHttpStatusDesc As String
-                    Dim ThisResponseString As String
 
                     ' A URL whose scheme does not produce an HttpWebRequest makes this cast throw.
                     ' The outer Catch then returns "".
@@ -608,7 +607,6 @@ Partial Public Class GlobalLibraryDLL
 
                     ThisHttpWebRequest.UserAgent = "Mozilla/5.0 (compatible; MSIE 9.0; Windows NT 6.1; WOW64; Trident/5.0)"
 
-                    ThisResponseString = ""
                     ThisHttpStatusCode = 0
                     ThisHttpStatusDesc = ""
 
@@ -634,8 +632,7 @@ Partial Public Class GlobalLibraryDLL
                                 ' order mark. The charset given in the response headers is not
                                 ' used.
                                 ThisStreamReader = New StreamReader(ThisStream)
-                                ThisResponseString = ThisStreamReader.ReadToEnd
-                                ReturnedFile = ThisResponseString
+                                ReturnedFile = ThisStreamReader.ReadToEnd
                             Catch ex2 As Exception
                                 ThisStreamReader.Close()
                                 ThisStream.Close()

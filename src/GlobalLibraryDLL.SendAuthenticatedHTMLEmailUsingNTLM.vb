@@ -15,10 +15,10 @@ Partial Public Class GlobalLibraryDLL
         Dim MailMessage As MailMessage
         ' AttachmentsOkayToAdd is reused: first for the validation pass, then for the pass that
         ' actually adds the files.
-        Dim IsOkayToSend, AttachmentsOkayToAdd As Boolean
+        Dim IsEmailSent, AttachmentsOkayToAdd As Boolean
 
         'Initialise Variables:-
-        IsOkayToSend = False
+        IsEmailSent = False
 
         'Carry out checks on variables:-
         If ReceivedToEmailAddress <> Nothing AndAlso ReceivedToEmailAddress <> "" Then
@@ -63,25 +63,25 @@ Partial Public Class GlobalLibraryDLL
                                                                                 ' nothing to attach must pass Nothing, not a new
                                                                                 ' empty ArrayList.
                                                                                 If ReceivedAttachmentsArrayList.Count > 0 Then
-                                                                                    Dim NoOfAttachmentsToAdd As Integer = 0
+                                                                                    Dim AttachmentCounter As Integer = 0
                                                                                     Dim ThereIsAProblemWithOneofTheAttachments As Boolean = False
                                                                                     ' The loop does not stop at the first bad entry. It
                                                                                     ' checks every item, and once the flag is set it
                                                                                     ' stays set, so a single bad path rejects the whole
                                                                                     ' list.
-                                                                                    For NoOfAttachmentsToAdd = 0 To ReceivedAttachmentsArrayList.Count - 1
+                                                                                    For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
                                                                                         ' In VB, comparing a string with Nothing using <>
                                                                                         ' treats Nothing as "", so this rejects both null
                                                                                         ' and empty entries.
-                                                                                        If ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd) <> Nothing AndAlso ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd) <> "" Then
-                                                                                            If IsFilePathValid(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd)) Then
+                                                                                        If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> Nothing AndAlso ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> "" Then
+                                                                                            If IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) Then
                                                                                                 ' The file name part of the path is checked on its
                                                                                                 ' own, in addition to the full path.
-                                                                                                If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd))) Then
+                                                                                                If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter))) Then
                                                                                                     ' The existence check runs against the file system
                                                                                                     ' of the machine executing this code, so the paths
                                                                                                     ' must be valid there.
-                                                                                                    If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd)) Then
+                                                                                                    If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) Then
                                                                                                         'Do nothing - continue sending email:-
                                                                                                     Else
                                                                                                         ThereIsAProblemWithOneofTheAttachments = True
@@ -177,20 +177,20 @@ Partial Public Class GlobalLibraryDLL
                                                                                                 ' accepted by one could be rejected by the other.
                                                                                                 If ReceivedAttachmentsArrayList IsNot Nothing Then
                                                                                                     If ReceivedAttachmentsArrayList.Count > 0 Then
-                                                                                                        Dim NoOfAttachmentsToAdd As Integer = 0
+                                                                                                        Dim AttachmentCounter As Integer = 0
                                                                                                         Dim ThereIsAProblemWithOneofTheAttachments As Boolean = False
-                                                                                                        For NoOfAttachmentsToAdd = 0 To ReceivedAttachmentsArrayList.Count - 1
-                                                                                                            If ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd) <> Nothing AndAlso ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd) <> "" Then
-                                                                                                                If IsFilePathValid(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd)) Then
-                                                                                                                    If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd))) Then
-                                                                                                                        If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd)) Then
+                                                                                                        For AttachmentCounter = 0 To ReceivedAttachmentsArrayList.Count - 1
+                                                                                                            If ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> Nothing AndAlso ReceivedAttachmentsArrayList.Item(AttachmentCounter) <> "" Then
+                                                                                                                If IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) Then
+                                                                                                                    If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter))) Then
+                                                                                                                        If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounter)) Then
                                                                                                                             'Add the file as an attachment:-
                                                                                                                             Try
                                                                                                                                 ' MailAttachment can still throw here, for example
                                                                                                                                 ' if the file cannot be opened. The failure is only
                                                                                                                                 ' recorded, the loop goes on, and the message is not
                                                                                                                                 ' sent.
-                                                                                                                                MailMessage.Attachments.Add(New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(NoOfAttachmentsToAdd)))
+                                                                                                                                MailMessage.Attachments.Add(New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(AttachmentCounter)))
                                                                                                                             Catch ex As Exception
                                                                                                                                 ThereIsAProblemWithOneofTheAttachments = True
                                                                                                                             End Try
@@ -231,86 +231,86 @@ Partial Public Class GlobalLibraryDLL
                                                                                                         ' This is set only after Send returns without an
                                                                                                         ' exception. True means the SMTP call succeeded, not
                                                                                                         ' that the message was delivered.
-                                                                                                        IsOkayToSend = True
+                                                                                                        IsEmailSent = True
                                                                                                     Catch ex As Exception
                                                                                                         ' Send failures, such as connection or
                                                                                                         ' authentication errors, are swallowed. The caller
                                                                                                         ' only sees False, and the exception detail is lost.
-                                                                                                        IsOkayToSend = False
+                                                                                                        IsEmailSent = False
                                                                                                     End Try
                                                                                                 Else
-                                                                                                    IsOkayToSend = False
+                                                                                                    IsEmailSent = False
                                                                                                 End If
                                                                                             Catch ex As Exception
-                                                                                                IsOkayToSend = False
+                                                                                                IsEmailSent = False
                                                                                             End Try
                                                                                         Else
-                                                                                            IsOkayToSend = False
+                                                                                            IsEmailSent = False
                                                                                         End If
                                                                                     Else
-                                                                                        IsOkayToSend = False
+                                                                                        IsEmailSent = False
                                                                                     End If
                                                                                 Else
-                                                                                    IsOkayToSend = False
+                                                                                    IsEmailSent = False
                                                                                 End If
                                                                             Else
-                                                                                IsOkayToSend = False
+                                                                                IsEmailSent = False
                                                                             End If
                                                                         Else
-                                                                            IsOkayToSend = False
+                                                                            IsEmailSent = False
                                                                         End If
                                                                     Else
-                                                                        IsOkayToSend = False
+                                                                        IsEmailSent = False
                                                                     End If
                                                                 Else
-                                                                    IsOkayToSend = False
+                                                                    IsEmailSent = False
                                                                 End If
                                                             Else
-                                                                IsOkayToSend = False
+                                                                IsEmailSent = False
                                                             End If
                                                         Else
-                                                            IsOkayToSend = False
+                                                            IsEmailSent = False
                                                         End If
                                                     Else
-                                                        IsOkayToSend = False
+                                                        IsEmailSent = False
                                                     End If
                                                 Else
-                                                    IsOkayToSend = False
+                                                    IsEmailSent = False
                                                 End If
                                             Else
-                                                IsOkayToSend = False
+                                                IsEmailSent = False
                                             End If
                                         Else
-                                            IsOkayToSend = False
+                                            IsEmailSent = False
                                         End If
                                     Else
-                                        IsOkayToSend = False
+                                        IsEmailSent = False
                                     End If
                                 Else
-                                    IsOkayToSend = False
+                                    IsEmailSent = False
                                 End If
                             Else
-                                IsOkayToSend = False
+                                IsEmailSent = False
                             End If
                         Else
-                            IsOkayToSend = False
+                            IsEmailSent = False
                         End If
                     Else
-                        IsOkayToSend = False
+                        IsEmailSent = False
                     End If
                 Else
-                    IsOkayToSend = False
+                    IsEmailSent = False
                 End If
             Else
-                IsOkayToSend = False
+                IsEmailSent = False
             End If
         Else
-            IsOkayToSend = False
+            IsEmailSent = False
         End If
 
         ' This is the single exit point, and the result depends only on the flag set in the
         ' branches above.
-        Return IsOkayToSend
+        Return IsEmailSent
     End Function
 
 End Class

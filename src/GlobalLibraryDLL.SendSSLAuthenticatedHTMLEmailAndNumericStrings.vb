@@ -68,9 +68,9 @@ Partial Public Class GlobalLibraryDLL
                                                                                         If ReceivedSMTPServerAddress <> Nothing Then
                                                                                             If ReceivedSMTPServerAddress <> "" Then
 
-                                                                                                ' ERRORFLAGA ENDS TRUE WHEN THE ATTACHMENT LIST IS
+                                                                                                ' ATTACHMENTSACCEPTEDFLAG ENDS TRUE WHEN THE ATTACHMENT LIST IS
                                                                                                 ' ACCEPTABLE, AND ONLY TRUE LETS THE SEND CONTINUE.
-                                                                                                Dim ErrorFlagA As Boolean = False
+                                                                                                Dim AttachmentsAcceptedFlag As Boolean = False
                                                                                                 If ReceivedAttachmentsArrayList IsNot Nothing Then
                                                                                                     ' AN EMPTY LIST IS REJECTED AND THE CALL RETURNS
                                                                                                     ' FALSE. A CALLER WITH NO ATTACHMENTS MUST PASS
@@ -106,21 +106,21 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                 TestAttachmentErrorFlag = True
                                                                                                             End If
                                                                                                         Next
-                                                                                                        ' ANY BAD ENTRY MAKES ERRORFLAGA FALSE, WHICH STOPS
+                                                                                                        ' ANY BAD ENTRY MAKES ATTACHMENTSACCEPTEDFLAG FALSE, WHICH STOPS
                                                                                                         ' THE SEND.
                                                                                                         If TestAttachmentErrorFlag = True Then
-                                                                                                            ErrorFlagA = False
+                                                                                                            AttachmentsAcceptedFlag = False
                                                                                                         Else
-                                                                                                            ErrorFlagA = True
+                                                                                                            AttachmentsAcceptedFlag = True
                                                                                                         End If
                                                                                                     Else
-                                                                                                        ErrorFlagA = False
+                                                                                                        AttachmentsAcceptedFlag = False
                                                                                                     End If
                                                                                                 Else
-                                                                                                    ErrorFlagA = True
+                                                                                                    AttachmentsAcceptedFlag = True
                                                                                                 End If
 
-                                                                                                If ErrorFlagA = True Then
+                                                                                                If AttachmentsAcceptedFlag = True Then
 
                                                                                                     If ReceivedUsername <> Nothing Then
                                                                                                         If ReceivedUsername <> "" Then
@@ -200,10 +200,10 @@ Partial Public Class GlobalLibraryDLL
 
                                                                                                                             ' THE ATTACHMENT CHECKS ARE REPEATED WHILE ADDING,
                                                                                                                             ' SO A FILE THAT FAILS NOW, E.G. ONE REMOVED SINCE
-                                                                                                                            ' THE FIRST PASS, STILL STOPS THE SEND. ERRORFLAGB
-                                                                                                                            ' HAS THE SAME MEANING AS ERRORFLAGA: TRUE MEANS THE
+                                                                                                                            ' THE FIRST PASS, STILL STOPS THE SEND. ATTACHMENTSADDEDFLAG
+                                                                                                                            ' HAS THE SAME MEANING AS ATTACHMENTSACCEPTEDFLAG: TRUE MEANS THE
                                                                                                                             ' LIST IS ACCEPTABLE.
-                                                                                                                            Dim ErrorFlagB As Boolean = False
+                                                                                                                            Dim AttachmentsAddedFlag As Boolean = False
                                                                                                                             If ReceivedAttachmentsArrayList IsNot Nothing Then
                                                                                                                                 If ReceivedAttachmentsArrayList.Count > 0 Then
                                                                                                                                     Dim AttachmentCounter As Integer = 0
@@ -239,21 +239,21 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                         End If
                                                                                                                                     Next
                                                                                                                                     If AttachmentErrorFlag = True Then
-                                                                                                                                        ErrorFlagB = False
+                                                                                                                                        AttachmentsAddedFlag = False
                                                                                                                                     Else
-                                                                                                                                        ErrorFlagB = True
+                                                                                                                                        AttachmentsAddedFlag = True
                                                                                                                                     End If
                                                                                                                                 Else
-                                                                                                                                    ErrorFlagB = False
+                                                                                                                                    AttachmentsAddedFlag = False
                                                                                                                                 End If
                                                                                                                             Else
-                                                                                                                                ErrorFlagB = True
+                                                                                                                                AttachmentsAddedFlag = True
                                                                                                                             End If
 
                                                                                                                             ' THE MESSAGE IS SENT ONLY IF EVERY ATTACHMENT WAS
                                                                                                                             ' ADDED, SO A MESSAGE WITH SOME ATTACHMENTS MISSING
                                                                                                                             ' IS NEVER SENT.
-                                                                                                                            If ErrorFlagB = True Then
+                                                                                                                            If AttachmentsAddedFlag = True Then
 
                                                                                                                                 Try
 

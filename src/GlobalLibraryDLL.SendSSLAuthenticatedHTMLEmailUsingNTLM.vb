@@ -11,56 +11,56 @@ Partial Public Class GlobalLibraryDLL
     Public Shared Function SendSSLAuthenticatedHTMLEmailUsingNTLMToEmailAddress_A_WithDisplayName_B_FromEmailAddress_C_WithDisplayName_D_AndReplyToAddress_E_WithDisplayName_F_AndSubject_G_AndImportance_H_AndMessageBody_I_UsingSMTPServer_J_WithAttachments_K_UsingUsername_L_AndPassword_M(ByVal ReceivedToEmailAddress As String, ByVal ReceivedToDisplayName As String, ByVal ReceivedFromEmailAddress As String, ByVal ReceivedFromDisplayName As String, ByVal ReceivedReplyToEmailAddress As String, ByVal ReceivedReplyToDisplayName As String, ByVal ReceivedMessageSubject As String, ByVal ReceivedImportance As String, ByVal ReceivedMessageBodyString As String, ByVal ReceivedSMTPServerAddress As String, ByVal ReceivedAttachmentsArrayList As ArrayList, ByVal ReceivedUsername As String, ByVal ReceivedPassword As String) As Boolean
         ' Returns True only when every check passes and the message was handed to the SMTP server.
         ' A False result does not say which input or step failed.
-        Dim ToSubmittedProcessorEmailDetailsAreCorrect As Boolean
-        ToSubmittedProcessorEmailDetailsAreCorrect = False
+        Dim IsEmailSent As Boolean
+        IsEmailSent = False
         ' In VB, comparing a String with = Nothing is also true for "", so a null or empty address
         ' stops here before the "" branch is reached.
         If ReceivedToEmailAddress = Nothing Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedToEmailAddress = "" Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf IsEmailAddressValid(ReceivedToEmailAddress) = False Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedToDisplayName Is Nothing = True Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf IsForenameSurnameValid(ReceivedToDisplayName) = False And ReceivedToDisplayName <> "" Then
             'IF DISPLAY NAME NOT VALID (Not valid as ""=valid format) THEN
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedFromEmailAddress = Nothing Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedFromEmailAddress = "" Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf IsEmailAddressValid(ReceivedFromEmailAddress) = False Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedFromDisplayName Is Nothing = True Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf IsForenameSurnameValid(ReceivedFromDisplayName) = False And ReceivedFromDisplayName <> "" Then
             'IF DISPLAY NAME NOT VALID (Not valid as ""=valid format) THEN
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedReplyToEmailAddress Is Nothing = True Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf IsEmailAddressValid(ReceivedReplyToEmailAddress) = False And ReceivedReplyToEmailAddress <> "" Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedReplyToDisplayName Is Nothing = True Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf IsForenameSurnameValid(ReceivedReplyToDisplayName) = False And ReceivedReplyToDisplayName <> "" Then
             'IF DISPLAY NAME NOT VALID (Not valid as ""=valid format) THEN
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedMessageSubject Is Nothing = True Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedMessageBodyString = Nothing Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedMessageBodyString = "" Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedImportance = Nothing Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedImportance = "" Then
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         ElseIf ReceivedImportance.Trim.ToLower = "low" Or ReceivedImportance.Trim.ToLower = "normal" Or ReceivedImportance.Trim.ToLower = "high" Then
             If ReceivedSMTPServerAddress = Nothing Then
-                ToSubmittedProcessorEmailDetailsAreCorrect = False
+                IsEmailSent = False
             ElseIf ReceivedSMTPServerAddress = "" Then
-                ToSubmittedProcessorEmailDetailsAreCorrect = False
+                IsEmailSent = False
             Else
 
                 'If the Received Email is DEFINITELY correct in its details then let's send it!
@@ -94,9 +94,7 @@ Partial Public Class GlobalLibraryDLL
                                 AtLeastOneAttachmentInArrayListHadIncorrectInformation = True
                             Else
                                 If IsFilePathValid(ReceivedAttachmentsArrayList(AttachmentsLoopVariable)) = True Then
-                                    Dim EndFilename As String
-                                    EndFilename = GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(AttachmentsLoopVariable))
-                                    If IsFilenameValid(EndFilename) = True Then
+                                    If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(AttachmentsLoopVariable))) = True Then
                                         If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList(AttachmentsLoopVariable)) = True Then
                                             'NOW THIS ATTACHMENT INFO IS CORRECT
                                         Else
@@ -130,17 +128,17 @@ Partial Public Class GlobalLibraryDLL
                 If IsEnteredAttachmentsInformationCorrect = True Then
 
                     If ReceivedUsername = Nothing Then
-                        ToSubmittedProcessorEmailDetailsAreCorrect = False
+                        IsEmailSent = False
                     ElseIf ReceivedUsername = "" Then
-                        ToSubmittedProcessorEmailDetailsAreCorrect = False
+                        IsEmailSent = False
                     ElseIf ReceivedUsername.IndexOf(" ") <> -1 Or ReceivedUsername.IndexOf(vbTab) <> -1 Or ReceivedUsername.IndexOf(vbCrLf) <> -1 Or ReceivedUsername.IndexOf(vbCr) <> -1 Or ReceivedUsername.IndexOf(vbLf) <> -1 Then
-                        ToSubmittedProcessorEmailDetailsAreCorrect = False
+                        IsEmailSent = False
                     Else
 
                         If ReceivedPassword = Nothing Then
-                            ToSubmittedProcessorEmailDetailsAreCorrect = False
+                            IsEmailSent = False
                         ElseIf ReceivedPassword = "" Then
-                            ToSubmittedProcessorEmailDetailsAreCorrect = False
+                            IsEmailSent = False
                         Else
 
                             'Let's send the SSL Authenticated Based Email now!
@@ -230,9 +228,7 @@ Partial Public Class GlobalLibraryDLL
                                                 AtLeastOneAttachmentInArrayListHadIncorrectInformation = True
                                             Else
                                                 If IsFilePathValid(ReceivedAttachmentsArrayList(AttachmentsLoopVariable)) = True Then
-                                                    Dim EndFilename As String
-                                                    EndFilename = GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(AttachmentsLoopVariable))
-                                                    If IsFilenameValid(EndFilename) = True Then
+                                                    If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList(AttachmentsLoopVariable))) = True Then
                                                         If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList(AttachmentsLoopVariable)) = True Then
                                                             'NOW THIS ATTACHMENT INFO IS CORRECT
 
@@ -283,32 +279,32 @@ Partial Public Class GlobalLibraryDLL
                                         End SyncLock
                                         ' True is set only after Send returns without an
                                         ' exception. Every other path leaves the result False.
-                                        ToSubmittedProcessorEmailDetailsAreCorrect = True
+                                        IsEmailSent = True
                                     Catch ex As Exception
-                                        ToSubmittedProcessorEmailDetailsAreCorrect = False
+                                        IsEmailSent = False
                                     End Try
 
                                 Else
-                                    ToSubmittedProcessorEmailDetailsAreCorrect = False
+                                    IsEmailSent = False
                                 End If
 
                             Catch ex As Exception
                                 'EMAIL NOT SENT
-                                ToSubmittedProcessorEmailDetailsAreCorrect = False
+                                IsEmailSent = False
                             End Try
 
                         End If
                     End If
                 Else
-                    ToSubmittedProcessorEmailDetailsAreCorrect = False
+                    IsEmailSent = False
                 End If
             End If
         Else
-            ToSubmittedProcessorEmailDetailsAreCorrect = False
+            IsEmailSent = False
         End If
         ' This is the single exit. Failures inside the sending block are caught and turned into
         ' False rather than thrown to the caller.
-        Return ToSubmittedProcessorEmailDetailsAreCorrect
+        Return IsEmailSent
     End Function
 
 

@@ -121,17 +121,17 @@ Partial Public Class GlobalLibraryDLL
             NoInvalidAttachmentFilesBoolean = True
         Else
             If ReceivedAttachmentsArrayList.Count > 0 Then
-                Dim InvalidFilePathCounterInteger As Integer = 0
+                Dim AttachmentCounterInteger As Integer = 0
                 Dim InvalidFilePathBoolean As Boolean = False
                 ' Every entry is checked without stopping early. A single missing, blank,
                 ' malformed or nonexistent path fails the whole send, even if the other files are
                 ' fine.
-                For InvalidFilePathCounterInteger = 0 To ReceivedAttachmentsArrayList.Count - 1 Step 1
-                    If ReceivedAttachmentsArrayList.Item(InvalidFilePathCounterInteger) <> Nothing Then
-                        If ReceivedAttachmentsArrayList.Item(InvalidFilePathCounterInteger) <> "" Then
-                            If IsFilePathValid(ReceivedAttachmentsArrayList.Item(InvalidFilePathCounterInteger)) = True Then
-                                If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(InvalidFilePathCounterInteger))) = True Then
-                                    If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(InvalidFilePathCounterInteger)) = False Then
+                For AttachmentCounterInteger = 0 To ReceivedAttachmentsArrayList.Count - 1 Step 1
+                    If ReceivedAttachmentsArrayList.Item(AttachmentCounterInteger) <> Nothing Then
+                        If ReceivedAttachmentsArrayList.Item(AttachmentCounterInteger) <> "" Then
+                            If IsFilePathValid(ReceivedAttachmentsArrayList.Item(AttachmentCounterInteger)) = True Then
+                                If IsFilenameValid(GetEndFilenameFromCompleteFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounterInteger))) = True Then
+                                    If DoesFileExistAtFullServerFilePath(ReceivedAttachmentsArrayList.Item(AttachmentCounterInteger)) = False Then
                                         InvalidFilePathBoolean = True
                                     Else
                                         'Do nothing, there is no error
@@ -148,7 +148,7 @@ Partial Public Class GlobalLibraryDLL
                     Else
                         InvalidFilePathBoolean = True
                     End If
-                Next InvalidFilePathCounterInteger
+                Next AttachmentCounterInteger
                 If InvalidFilePathBoolean = True Then
                     NoInvalidAttachmentFilesBoolean = False
                 Else
@@ -277,8 +277,7 @@ Partial Public Class GlobalLibraryDLL
                                             Try
                                                 ' Only paths that passed the existence check reach
                                                 ' the constructor.
-                                                Dim NewMailAttachment As New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(SendAttachmentCounterInteger))
-                                                NewMailMessage.Attachments.Add(NewMailAttachment)
+                                                NewMailMessage.Attachments.Add(New System.Web.Mail.MailAttachment(ReceivedAttachmentsArrayList.Item(SendAttachmentCounterInteger)))
                                             Catch SendEmailAttachMessageToEmailRecipientException As Exception
                                                 ' A failure to create or add one attachment is
                                                 ' recorded and the loop carries on, so the message

@@ -231,19 +231,19 @@ Partial Public Class GlobalLibraryDLL
                                                                                                     ' Building and sending the message are wrapped so
                                                                                                     ' that any exception is turned into a False return.
                                                                                                     Try
-                                                                                                        Dim ReturnMailMessage As New Mail.MailMessage()
+                                                                                                        Dim NewMailMessage As New Mail.MailMessage()
                                                                                                         'Constructs email in memory
                                                                                                         'Sets the from and to addresses
                                                                                                         If ReceivedToDisplayName <> "" Then
-                                                                                                            ReturnMailMessage.To = ReceivedToDisplayName + " <" + ReceivedToEmailAddress + ">"
+                                                                                                            NewMailMessage.To = ReceivedToDisplayName + " <" + ReceivedToEmailAddress + ">"
                                                                                                         Else
-                                                                                                            ReturnMailMessage.To = ReceivedToEmailAddress
+                                                                                                            NewMailMessage.To = ReceivedToEmailAddress
                                                                                                         End If
 
                                                                                                         If ReceivedFromDisplayName <> "" Then
-                                                                                                            ReturnMailMessage.From = ReceivedFromDisplayName + " <" + ReceivedFromEmailAddress + ">"
+                                                                                                            NewMailMessage.From = ReceivedFromDisplayName + " <" + ReceivedFromEmailAddress + ">"
                                                                                                         Else
-                                                                                                            ReturnMailMessage.From = ReceivedFromEmailAddress
+                                                                                                            NewMailMessage.From = ReceivedFromEmailAddress
                                                                                                         End If
 
                                                                                                         'Adds the reply to email address
@@ -251,9 +251,9 @@ Partial Public Class GlobalLibraryDLL
                                                                                                             If ReceivedReplyToDisplayName <> "" Then
                                                                                                                 ' Reply-To is added as a raw header string in the
                                                                                                                 ' same "Name <address>" form used for To and From.
-                                                                                                                ReturnMailMessage.Headers.Add("Reply-To", ReceivedReplyToDisplayName + " <" + ReceivedReplyToEmailAddress + ">")
+                                                                                                                NewMailMessage.Headers.Add("Reply-To", ReceivedReplyToDisplayName + " <" + ReceivedReplyToEmailAddress + ">")
                                                                                                             Else
-                                                                                                                ReturnMailMessage.Headers.Add("Reply-To", ReceivedReplyToEmailAddress)
+                                                                                                                NewMailMessage.Headers.Add("Reply-To", ReceivedReplyToEmailAddress)
                                                                                                             End If
                                                                                                         End If
 
@@ -262,28 +262,28 @@ Partial Public Class GlobalLibraryDLL
                                                                                                             ' Subject is only set when there is text, so an
                                                                                                             ' empty subject leaves the property as it was
                                                                                                             ' created.
-                                                                                                            ReturnMailMessage.Subject = ReceivedMessageSubject
+                                                                                                            NewMailMessage.Subject = ReceivedMessageSubject
                                                                                                         End If
 
                                                                                                         'Sets the body format to HTML
-                                                                                                        ReturnMailMessage.BodyFormat = Mail.MailFormat.Html
+                                                                                                        NewMailMessage.BodyFormat = Mail.MailFormat.Html
 
                                                                                                         'Sets the email importance
                                                                                                         If ReceivedImportance.Trim.ToLower = "low" Then
-                                                                                                            ReturnMailMessage.Priority = Mail.MailPriority.Low
+                                                                                                            NewMailMessage.Priority = Mail.MailPriority.Low
                                                                                                         ElseIf ReceivedImportance.Trim.ToLower = "normal" Then
-                                                                                                            ReturnMailMessage.Priority = Mail.MailPriority.Normal
+                                                                                                            NewMailMessage.Priority = Mail.MailPriority.Normal
                                                                                                         ElseIf ReceivedImportance.Trim.ToLower = "high" Then
-                                                                                                            ReturnMailMessage.Priority = Mail.MailPriority.High
+                                                                                                            NewMailMessage.Priority = Mail.MailPriority.High
                                                                                                         Else
-                                                                                                            ReturnMailMessage.Priority = Mail.MailPriority.Normal
+                                                                                                            NewMailMessage.Priority = Mail.MailPriority.Normal
                                                                                                         End If
 
                                                                                                         'Sets the body of the email
-                                                                                                        ReturnMailMessage.Body = vbCrLf + vbCrLf + ReceivedMessageBodyString + vbCrLf + vbCrLf
+                                                                                                        NewMailMessage.Body = vbCrLf + vbCrLf + ReceivedMessageBodyString + vbCrLf + vbCrLf
 
                                                                                                         'Attaches the files listed in the passed attachment file attachment array list
-                                                                                                        Dim AttachmentsAttachmentCheckPass As Boolean = False
+                                                                                                        Dim AttachmentsAddedCheckPass As Boolean = False
                                                                                                         ' The attachment entries are checked again here
                                                                                                         ' while they are attached, so a file that no longer
                                                                                                         ' exists, or one that MailAttachment throws on,
@@ -311,7 +311,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                         ' failed, and the message is then not sent.
                                                                                                                                         Try
                                                                                                                                             'Attaches the specified file to the email
-                                                                                                                                            ReturnMailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList(AttachmentCount)))
+                                                                                                                                            NewMailMessage.Attachments.Add(New MailAttachment(ReceivedAttachmentsArrayList(AttachmentCount)))
                                                                                                                                         Catch ex As Exception
                                                                                                                                             AttachmentCheckFailure = True
                                                                                                                                         End Try
@@ -344,23 +344,23 @@ Partial Public Class GlobalLibraryDLL
 
                                                                                                                 'Uses the failure value to determine whether all file records are valid
                                                                                                                 If AttachmentCheckFailure = True Then
-                                                                                                                    AttachmentsAttachmentCheckPass = False
+                                                                                                                    AttachmentsAddedCheckPass = False
                                                                                                                 Else
-                                                                                                                    AttachmentsAttachmentCheckPass = True
+                                                                                                                    AttachmentsAddedCheckPass = True
                                                                                                                 End If
 
                                                                                                                 'If no file records are found, rejects the process
                                                                                                             Else
-                                                                                                                AttachmentsAttachmentCheckPass = False
+                                                                                                                AttachmentsAddedCheckPass = False
                                                                                                             End If
 
                                                                                                             'If no files need to be attached returns that the attachments check passed
                                                                                                         Else
-                                                                                                            AttachmentsAttachmentCheckPass = True
+                                                                                                            AttachmentsAddedCheckPass = True
                                                                                                         End If
 
                                                                                                         'If the attachments attachment check was successful, carries on sending the email
-                                                                                                        If AttachmentsAttachmentCheckPass = True Then
+                                                                                                        If AttachmentsAddedCheckPass = True Then
                                                                                                             ' Send errors are caught here and give False. The
                                                                                                             ' message object is built but simply discarded.
                                                                                                             Try
@@ -371,7 +371,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                 ' uses the server passed in.
                                                                                                                 SyncLock GetType(System.Web.Mail.SmtpMail)
                                                                                                                     SmtpMail.SmtpServer = ReceivedSMTPServerAddress
-                                                                                                                    SmtpMail.Send(ReturnMailMessage)
+                                                                                                                    SmtpMail.Send(NewMailMessage)
                                                                                                                 End SyncLock
                                                                                                                 ' True means the server set above accepted the
                                                                                                                 ' message through SmtpMail.Send without an

@@ -289,7 +289,7 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 							If ReceivedMasteryScore >= -1 Then
 								If ReceivedLaunchPageRelativeFilePath <> Nothing Then
 									If ReceivedLaunchPageRelativeFilePath <> "" Then
-										Dim PassCheck4 As Boolean = False
+										Dim IsReceivedLaunchPageRelativeFilePathValid As Boolean = False
 										' And binds tighter than Or, so this passes a bare
 										' filename, or a backslash-free relative path. For the
 										' path, slashes are swapped for backslashes under a
@@ -297,7 +297,7 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 										' it, e.g. "content/index.html" is checked as
 										' "x:\content\index.html".
 										If IsFilenameValid(ReceivedLaunchPageRelativeFilePath) = True Or ReceivedLaunchPageRelativeFilePath.IndexOf("\") = -1 And IsFilePathValid("x:\" & Replace(ReceivedLaunchPageRelativeFilePath, "/", "\")) = True And IsFilenameValid(GetEndFilenameFromCompleteFilePath("x:\" & Replace(ReceivedLaunchPageRelativeFilePath, "/", "\"))) = True Then
-											PassCheck4 = True
+											IsReceivedLaunchPageRelativeFilePathValid = True
 										Else
 											If ReceivedLaunchPageRelativeFilePath.IndexOf("?") <> -1 Then
 												If ReceivedLaunchPageRelativeFilePath.IndexOf("\") = -1 Then
@@ -313,47 +313,47 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 																		If ReceivedLaunchPageRelativeFilePath.Length >= 8 Then
 																			If ReceivedLaunchPageRelativeFilePath.ToLower.Substring(0, 8) <> "https://" Then
 																				If IsURLValid("http://" & ReceivedLaunchPageRelativeFilePath) = True Then
-																					PassCheck4 = True
+																					IsReceivedLaunchPageRelativeFilePathValid = True
 																				Else
-																					PassCheck4 = False
+																					IsReceivedLaunchPageRelativeFilePathValid = False
 																				End If ' If IsURLValid("http://" & ReceivedLaunchPageRelativeFilePath) = True Then
 																			Else
-																				PassCheck4 = False
+																				IsReceivedLaunchPageRelativeFilePathValid = False
 																			End If ' If ReceivedLaunchPageRelativeFilePath.ToLower.Substring(0, 8) <> "https://" Then
 																		Else
 																			If IsURLValid("http://" & ReceivedLaunchPageRelativeFilePath) = True Then
-																				PassCheck4 = True
+																				IsReceivedLaunchPageRelativeFilePathValid = True
 																			Else
-																				PassCheck4 = False
+																				IsReceivedLaunchPageRelativeFilePathValid = False
 																			End If
 																		End If
 																	Else
-																		PassCheck4 = False
+																		IsReceivedLaunchPageRelativeFilePathValid = False
 																	End If ' If ReceivedLaunchPageRelativeFilePath.ToLower.Substring(0, 7) <> "file://" Then
 																Else
-																	PassCheck4 = False
+																	IsReceivedLaunchPageRelativeFilePathValid = False
 																End If ' If ReceivedLaunchPageRelativeFilePath.ToLower.Substring(0, 7) <> "http://" Then
 															Else
 																If IsURLValid("http://" & ReceivedLaunchPageRelativeFilePath) = True Then
-																	PassCheck4 = True
+																	IsReceivedLaunchPageRelativeFilePathValid = True
 																Else
-																	PassCheck4 = False
+																	IsReceivedLaunchPageRelativeFilePathValid = False
 																End If
 															End If ' If ReceivedLaunchPageRelativeFilePath.Length >= 7 Then
 														Else
-															PassCheck4 = False
+															IsReceivedLaunchPageRelativeFilePathValid = False
 														End If ' If ReceivedLaunchPageRelativeFilePath.Substring(0, 1) <> "?" And ReceivedLaunchPageRelativeFilePath.Substring(ReceivedLaunchPageRelativeFilePath.Length - 1, 1) <> "?" Then
 													Else
-														PassCheck4 = False
+														IsReceivedLaunchPageRelativeFilePathValid = False
 													End If ' If ReceivedLaunchPageRelativeFilePath.Substring(0, 1) <> "/" Then
 												Else
-													PassCheck4 = False
+													IsReceivedLaunchPageRelativeFilePathValid = False
 												End If ' If ReceivedLaunchPageRelativeFilePath.IndexOf("\") = -1 Then 
 											Else
-												PassCheck4 = False
+												IsReceivedLaunchPageRelativeFilePathValid = False
 											End If ' If ReceivedLaunchPageRelativeFilePath.IndexOf("?") <> -1 Then
 										End If
-										If PassCheck4 = True Then
+										If IsReceivedLaunchPageRelativeFilePathValid = True Then
 											' Launch data must not be Nothing; an empty string
 											' just leaves out datafromlms.
 											If ReceivedLaunchData IsNot Nothing Then
@@ -408,7 +408,7 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 															ReceivedCustomSCOIDString = Now.Ticks.ToString
 														End If
 													End If
-													Dim PassCheck2 As Boolean = True
+													Dim IsReceivedCustomSCOIDStringValid As Boolean = True
 													' Caller-supplied IDs are cut to 30 characters too,
 													' so two IDs sharing their first 30 characters end
 													' up the same.
@@ -416,21 +416,21 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 														ReceivedCustomSCOIDString = ReceivedCustomSCOIDString.Substring(0, 30)
 													End If ' If ReceivedCustomSCOIDString.Length > 30 Then
 													If ReceivedCustomSCOIDString.Length <= 30 Then
-														Dim CheckCounter1099 As Integer = 0
-														For CheckCounter1099 = 0 To ReceivedCustomSCOIDString.Length - 1
+														Dim CustomSCOIDStringCharacterCounter As Integer = 0
+														For CustomSCOIDStringCharacterCounter = 0 To ReceivedCustomSCOIDString.Length - 1
 															' Every character must be a letter or digit. A
 															' caller-supplied ID is not stripped, so "mod-1"
 															' makes the whole result empty.
-															If IsCharacterAnAlphaCharacter(ReceivedCustomSCOIDString.Substring(CheckCounter1099, 1)) = True Or IsCharacterANumericCharacter(ReceivedCustomSCOIDString.Substring(CheckCounter1099, 1)) = True Then
+															If IsCharacterAnAlphaCharacter(ReceivedCustomSCOIDString.Substring(CustomSCOIDStringCharacterCounter, 1)) = True Or IsCharacterANumericCharacter(ReceivedCustomSCOIDString.Substring(CustomSCOIDStringCharacterCounter, 1)) = True Then
 
 															Else
-																PassCheck2 = False
-															End If ' If IsCharacterANumericCharacter(ReceivedCustomSCOIDString.Substring(CheckCounter1099, 1)) = True Then
+																IsReceivedCustomSCOIDStringValid = False
+															End If ' If IsCharacterANumericCharacter(ReceivedCustomSCOIDString.Substring(CustomSCOIDStringCharacterCounter, 1)) = True Then
 														Next
 													Else
-														PassCheck2 = False
+														IsReceivedCustomSCOIDStringValid = False
 													End If ' If ReceivedCustomSCOIDString.Length <= 30 Then
-													If PassCheck2 = True Then '	If PassCheck2 = True Then
+													If IsReceivedCustomSCOIDStringValid = True Then '	If IsReceivedCustomSCOIDStringValid = True Then
 														' The declared encoding is iso-8859-1, so whatever
 														' saves this string has to write it in that encoding
 														' for non-ASCII text to read back correctly.
@@ -525,7 +525,7 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 														ReturnData &= "</manifest>"
 													Else
 														ReturnData = ""
-													End If ' If PassCheck2 = True Then 
+													End If ' If IsReceivedCustomSCOIDStringValid = True Then 
 												Else
 													ReturnData = ""
 												End If
@@ -534,7 +534,7 @@ Public Shared Function GetCompleteSCORM12ManifestFileStringForSCOTitle_A_AndDesc
 											End If
 										Else
 											ReturnData = ""
-										End If ' If PassCheck4 = True Then
+										End If ' If IsReceivedLaunchPageRelativeFilePathValid = True Then
 									Else
 										ReturnData = ""
 									End If ' If ReceivedLaunchPageRelativeFilePath <> "" Then

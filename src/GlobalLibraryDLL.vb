@@ -838,7 +838,7 @@ Partial Public Class GlobalLibraryDLL
 
 #End Region
 
-#Region "Send Authenticated Plain Text Email"
+#Region "Send UnAuthenticated Plain Text Email"
 
     ''' <summary>
     ''' Each argument is checked in turn, and the first failing check makes the function return
@@ -1243,7 +1243,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                         ' stops the send. A single failure cancels the whole
                                                                                                         ' message rather than sending it with fewer
                                                                                                         ' attachments.
-                                                                                                        Dim myAttachmentStillsVariableCheck As Boolean = False
+                                                                                                        Dim myAttachmentsAddedCheck As Boolean = False
 
                                                                                                         'Checks whether the ReceivedAttachmentsArrayList exists 
                                                                                                         'in the ArrayList passed to this function.  There is no 
@@ -1298,7 +1298,7 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                                         Catch myAttachmentException As Exception
 
                                                                                                                                             'Attachment error, don't send this file, don't change the 
-                                                                                                                                            'myAttachmentStillsVariableCheck to allow it to be used 
+                                                                                                                                            'myAttachmentsAddedCheck to allow it to be used 
                                                                                                                                             'for checking if pictures should be attached or not
                                                                                                                                             myFileNameInArrayNotValid = True
 
@@ -1346,33 +1346,33 @@ Partial Public Class GlobalLibraryDLL
                                                                                                                 If (myFileNameInArrayNotValid = True) Then
 
                                                                                                                     'File doesn't conform to file naming conventions for attachment within E-mail
-                                                                                                                    myAttachmentStillsVariableCheck = False
+                                                                                                                    myAttachmentsAddedCheck = False
 
                                                                                                                 Else
 
                                                                                                                     'File names conforms to file naming conventions for attachment within E-mail
-                                                                                                                    myAttachmentStillsVariableCheck = True
+                                                                                                                    myAttachmentsAddedCheck = True
 
                                                                                                                 End If
 
                                                                                                             Else
 
                                                                                                                 'No value in attached ArrayList so don't send any
-                                                                                                                myAttachmentStillsVariableCheck = False
+                                                                                                                myAttachmentsAddedCheck = False
 
                                                                                                             End If
 
                                                                                                         Else
 
                                                                                                             'No attachment reference
-                                                                                                            myAttachmentStillsVariableCheck = True
+                                                                                                            myAttachmentsAddedCheck = True
 
                                                                                                         End If
 
                                                                                                         ' The message is sent only when the second pass over
                                                                                                         ' the attachments found no problem. Otherwise it is
                                                                                                         ' dropped without contacting the server.
-                                                                                                        If (myAttachmentStillsVariableCheck = True) Then
+                                                                                                        If (myAttachmentsAddedCheck = True) Then
 
                                                                                                             ' SmtpMail.SmtpServer is a Shared property. The
                                                                                                             ' server set here stays in effect for every later
